@@ -1,0 +1,56 @@
+Partial Class FoodPackageView
+    Inherits TALMEBEX.ClinicServicesDataModule.BaseClass_ParticipantHeader_Navigator_Form
+
+    Friend WithEvents btnVerify As System.Windows.Forms.Button
+    Friend WithEvents btnCopy As System.Windows.Forms.Button
+    Friend WithEvents lblFoodPackageStatusVerified As System.Windows.Forms.Label
+    Friend WithEvents lblPackageEndDate As System.Windows.Forms.Label
+    Friend WithEvents lblPackageEndDateData As System.Windows.Forms.Label
+    Friend WithEvents chkSpecialDiet As System.Windows.Forms.CheckBox
+    Friend WithEvents chkLockPackageUse As System.Windows.Forms.CheckBox
+    Friend WithEvents cboModelFoodPackageSelector As TALMEBEX.Infrastructure.Control.WICComboBox
+    Friend WithEvents lblModelPackageSelector As System.Windows.Forms.Label
+    Friend WithEvents lblFoodPackageName As System.Windows.Forms.Label
+    Friend WithEvents lblFoodIssuanceDayData As System.Windows.Forms.Label
+    Friend WithEvents lblFoodIssuance As System.Windows.Forms.Label
+    Friend WithEvents btnAddFood As System.Windows.Forms.Button
+    Friend WithEvents btnRemoveFood As System.Windows.Forms.Button
+    Friend WithEvents btnRemoveFI As System.Windows.Forms.Button
+    Friend WithEvents btnAddFI As System.Windows.Forms.Button
+    Friend WithEvents lblGridHeader As System.Windows.Forms.Label
+    Friend WithEvents grdFoodPackage As TALMEBEX.Infrastructure.Control.WICDataGridView
+    Friend WithEvents lblComment As System.Windows.Forms.Label
+    Friend WithEvents txtComment As System.Windows.Forms.TextBox
+    Friend WithEvents extBase As TALMEBEX.Infrastructure.Control.WICExtender
+    Friend WithEvents bsParticipantRX As System.Windows.Forms.BindingSource
+    Friend WithEvents bsContent As System.Windows.Forms.BindingSource
+    Friend WithEvents lblSpecialDiet As System.Windows.Forms.Label
+    Friend WithEvents lblLoclUseOfPackage As System.Windows.Forms.Label
+    Friend WithEvents lblFoodPackageStatusUnVerified As System.Windows.Forms.Label
+    Friend WithEvents colCategory As System.Windows.Forms.DataGridViewComboBoxColumn
+    Friend WithEvents colCategoryDescription As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents colItem As System.Windows.Forms.DataGridViewComboBoxColumn
+    Friend WithEvents colItemDescription As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents colMonth As System.Windows.Forms.DataGridViewComboBoxColumn
+    Friend WithEvents colStatus As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents colTotal As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents colDirect As System.Windows.Forms.DataGridViewCheckBoxColumn
+    Friend WithEvents colUOM As System.Windows.Forms.DataGridViewComboBoxColumn
+    Friend WithEvents colMedDocID As System.Windows.Forms.DataGridViewComboBoxColumn
+    Friend WithEvents colMedDocNr As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents BindingSource1 As System.Windows.Forms.BindingSource
+    Friend WithEvents btnDocumentation As System.Windows.Forms.LinkLabel
+    Friend WithEvents lblContract As System.Windows.Forms.Label
+    Friend WithEvents lblSelfReported As System.Windows.Forms.Label
+    Friend WithEvents chkSelfReported As System.Windows.Forms.CheckBox
+    Friend WithEvents txtDetails As System.Windows.Forms.TextBox
+    Friend WithEvents lblWICFormulaLevel As System.Windows.Forms.Label
+    Friend WithEvents Label3 As Label
+    Friend WithEvents lblDetails As System.Windows.Forms.Label
+    Private WithEvents lblFoodPackagenameData As System.Windows.Forms.Label
+    Friend WithEvents hpHelp As System.Windows.Forms.HelpProvider
+    Friend WithEvents lblDuplicate As System.Windows.Forms.Label
+    Friend WithEvents grpView As System.Windows.Forms.GroupBox
+    Friend WithEvents rdoFull As RadioButton
+    Friend WithEvents rdoOneThird As RadioButton
+End Class
