@@ -284,7 +284,7 @@ Partial Public Class FoodPackageView
                     Dim ht As New Hashtable
                     ht.Add("ID", row("ItemID"))
                     Dim currentItem = _presenter.DescriptionList.FindFirstInTheList(ht)
-                    Dim ProductDetails = _presenter.Products(currentItem.Prod_ID)
+                    Dim ProductDetails = _presenter.ProductItem(currentItem.Prod_ID)
 
                     If ProductDetails Is Nothing = False Then
                         'Item not in the database like FFF in cModels

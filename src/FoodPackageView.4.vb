@@ -14,8 +14,8 @@ Partial Public Class FoodPackageView
     Implements IFoodPackageView
 
     Private Sub bsParticipantRX_ListChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ListChangedEventArgs) Handles bsParticipantRX.ListChanged
-        If e.ListChangedType = ComponentModel.ListChangedType.ItemAdded OrElse
-                e.ListChangedType = ComponentModel.ListChangedType.ItemDeleted Then
+        If e.ListChangedType = System.ComponentModel.ListChangedType.ItemAdded OrElse
+                e.ListChangedType = System.ComponentModel.ListChangedType.ItemDeleted Then
             ' Adding or deleting a package shifts the dates; an open-ended package shows no end
             ' date.
             _presenter.AdjustDates()
@@ -29,7 +29,7 @@ Partial Public Class FoodPackageView
     Private Sub bsContent_ListChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ListChangedEventArgs) Handles bsContent.ListChanged
         ' ItemChanged also fires while the grid is loaded or a value is reformatted; _bLoadingGrid
         ' skips the container sync and validation in that case.
-        If e.ListChangedType = ComponentModel.ListChangedType.ItemChanged AndAlso
+        If e.ListChangedType = System.ComponentModel.ListChangedType.ItemChanged AndAlso
             Not CurrentParticipantRX Is Nothing AndAlso
             Not CurrentFoodItem Is Nothing AndAlso
             Not _bLoadingGrid Then
@@ -72,7 +72,7 @@ Partial Public Class FoodPackageView
                     Dim searchCriteria As Hashtable
 
                     'Remove the currently selected Item from the PRC list.
-                    Dim oPRC As cParticipantRXProdContainer = Me(_curItem, CLng(CurrentFoodItem.Item("ContainerDuplicationNr")), CStr(CurrentFoodItem.Item("Month")))
+                    Dim oPRC As cParticipantRXProdContainer = Me.CurrentParticipantRXProdContainer(_curItem, CLng(CurrentFoodItem.Item("ContainerDuplicationNr")), CStr(CurrentFoodItem.Item("Month")))
 
                     If Not oPRC Is Nothing Then
                         If Not oPRC.isNew Then CurrentParticipantRX.cParticipantRxProdContainerDeletedList.Add(oPRC)
@@ -147,7 +147,7 @@ Partial Public Class FoodPackageView
             If _lastColumnChanged = colMonth.Index Then
                 If Not _curMonth.Equals(CurrentFoodItem.Item("Month")) Then
                     'Remove the currently selected Item from the PRC list.
-                    Dim oPRC As cParticipantRXProdContainer = Me(CType(CurrentFoodItem.Item("ItemID"), Guid), CLng(CurrentFoodItem.Item("ContainerDuplicationNr")), _curMonth)
+                    Dim oPRC As cParticipantRXProdContainer = Me.CurrentParticipantRXProdContainer(CType(CurrentFoodItem.Item("ItemID"), Guid), CLng(CurrentFoodItem.Item("ContainerDuplicationNr")), _curMonth)
 
                     If Not oPRC Is Nothing Then
                         If Not oPRC.isNew Then CurrentParticipantRX.cParticipantRxProdContainerDeletedList.Add(oPRC)
@@ -155,7 +155,7 @@ Partial Public Class FoodPackageView
                     End If
 
                     'Add the new PRC to the list.
-                    Dim firstCI As cParticipantRXProdContainer = Me(CType(CurrentFoodItem.Item("ItemID"), Guid), CLng(CurrentFoodItem.Item("ContainerDuplicationNr")), CStr(CurrentFoodItem.Item("Month")))
+                    Dim firstCI As cParticipantRXProdContainer = Me.CurrentParticipantRXProdContainer(CType(CurrentFoodItem.Item("ItemID"), Guid), CLng(CurrentFoodItem.Item("ContainerDuplicationNr")), CStr(CurrentFoodItem.Item("Month")))
                     ' A container already stored under the new month is kept and relabelled. A new
                     ' one is created only for EVEN, ODD or ALL, so any other month value leaves
                     ' the row with no container.
@@ -181,7 +181,7 @@ Partial Public Class FoodPackageView
             '****************************************************************************************************************************************
             If _lastColumnChanged = colMedDocID.Index Then
                 If Not _curDoc.Equals(CurrentFoodItem.Item("MedDocID")) Then
-                    Dim firstCI As cParticipantRXProdContainer = Me(CType(CurrentFoodItem.Item("ItemID"), Guid), CLng(CurrentFoodItem.Item("ContainerDuplicationNr")), CStr(CurrentFoodItem.Item("Month")))
+                    Dim firstCI As cParticipantRXProdContainer = Me.CurrentParticipantRXProdContainer(CType(CurrentFoodItem.Item("ItemID"), Guid), CLng(CurrentFoodItem.Item("ContainerDuplicationNr")), CStr(CurrentFoodItem.Item("Month")))
 
                     ' Without an existing container, one is created only when a document is
                     ' chosen; clearing the document on a row with no container adds nothing.
@@ -204,7 +204,7 @@ Partial Public Class FoodPackageView
 
             '****************************************************************************************************************************************
             If _lastColumnChanged = colDirect.Index Then
-                Dim firstCI As cParticipantRXProdContainer = Me(CType(CurrentFoodItem.Item("ItemID"), Guid), CLng(CurrentFoodItem.Item("ContainerDuplicationNr")), CStr(CurrentFoodItem.Item("Month")))
+                Dim firstCI As cParticipantRXProdContainer = Me.CurrentParticipantRXProdContainer(CType(CurrentFoodItem.Item("ItemID"), Guid), CLng(CurrentFoodItem.Item("ContainerDuplicationNr")), CStr(CurrentFoodItem.Item("Month")))
 
                 If Not firstCI Is Nothing Then
                     firstCI.DirectShipIn = CBool(CurrentFoodItem.Item("Direct"))
@@ -267,7 +267,7 @@ Partial Public Class FoodPackageView
 
     Private Sub UpdatePconID()
         ' Update the PCON_ID
-        Dim pcon As cParticipantRXProdContainer = Me(_curItem, _curDuplicationNr, _curMonth)
+        Dim pcon As cParticipantRXProdContainer = Me.CurrentParticipantRXProdContainer(_curItem, _curDuplicationNr, _curMonth)
 
         ' The container is found by the saved _cur* values, not by the row, so callers must set
         ' those first. A nonempty ItemID rekeys an existing container or adds a new one. An empty

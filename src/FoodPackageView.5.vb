@@ -518,7 +518,7 @@ Partial Public Class FoodPackageView
             Dim pCount As Integer = Me.CurrentParticipantRX.RxFoodPackage.Tables(0).Rows.Count
             ' This finds the container matching the row's ItemID, ContainerDuplicationNr and
             ' Month.
-            Dim fiPC As cParticipantRXProdContainer = Me(CType(Me.CurrentFoodItem.Item("ItemID"), Guid), CType(Me.CurrentFoodItem.Item("ContainerDuplicationNr"), Long), CStr(Me.CurrentFoodItem.Item("Month")))
+            Dim fiPC As cParticipantRXProdContainer = Me.CurrentParticipantRXProdContainer(CType(Me.CurrentFoodItem.Item("ItemID"), Guid), CType(Me.CurrentFoodItem.Item("ContainerDuplicationNr"), Long), CStr(Me.CurrentFoodItem.Item("Month")))
 
             If Not fiPC Is Nothing Then
 
