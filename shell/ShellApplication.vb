@@ -1,7 +1,19 @@
 Imports System.IO
 Imports Microsoft.Practices.CompositeUI
 Imports TALMEBEX.Infrastructure.Interface.Constants
+Imports TALMEBEX
 Imports TALMEBEX.Food.FoodPackage
+Imports TALMEBEX.Infrastructure.Interface.Services
+Imports TALMEBEX.SystemParameterController.Interface.Services
+Imports TALMEBEX.CodeController.Interface.Services
+Imports TALMEBEX.ErrorMessageController.Interface.Services
+Imports TALMEBEX.FoodRuleController.Interface.Services
+Imports TALMEBEX.ClinicServicesDataModule.Interface.Services
+Imports TALMEBEX.SecurityController.Interface.Services
+Imports TALMEBEX.UserController.Interface.Services
+Imports TALMEBEX.CacheConfigController.Interface.Services
+Imports TALMEBEX.ProfileFallbackController.Interface.Services
+Imports TALMEBEX.LoginController.Interface.Services
 
 ''' <summary>
 ''' Starts the shell: Shell.exe [data folder]; the folder defaults to Data beside the program.
@@ -22,7 +34,20 @@ Public Module ShellApplication
     ''' </summary>
     Public Function CreateRootWorkItem(ByVal dataFolder As String, ByVal form As ShellForm) As WorkItem
         Dim root As New WorkItem
+        Dim foodRules As New FoodRuleController.FoodRuleService(dataFolder)
+        Dim codes As New CodeController.CodeService(dataFolder)
         With root.Services
+            .Add(Of ISystemParameterService)(New SystemParameterController.SystemParameterService(dataFolder))
+            .Add(Of ICodeService)(codes)
+            .Add(Of IErrorMessageService)(New ErrorMessageController.ErrorMessageService(dataFolder))
+            .Add(Of IFoodRuleService)(foodRules)
+            .Add(Of IClinicServicesDataModuleService)(New ClinicServicesDataModule.ClinicServicesDataModuleService(dataFolder, foodRules, codes))
+            .Add(Of ISecurityService)(New SecurityController.SecurityService(dataFolder))
+            .Add(Of IUserService)(New UserController.UserService(dataFolder))
+            .Add(Of ICacheConfigService)(New CacheConfigController.CacheConfigService(dataFolder))
+            .Add(Of IProfileFallbackService)(New ProfileFallbackController.ProfileFallbackService(dataFolder))
+            .Add(Of IEntityTranslatorService)(New EntityTranslatorService())
+            .Add(Of ILoginService)(New LoginController.LoginService(dataFolder))
         End With
         root.Workspaces.Add(form.MainWorkspace, WorkspaceNames.MainWorkspace)
         root.Workspaces.Add(New TALMEBEX.Infrastructure.Library.UI.WindowWorkspace(form), WorkspaceNames.ModalWindows)

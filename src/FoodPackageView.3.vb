@@ -559,6 +559,8 @@ Partial Public Class FoodPackageView
     End Sub
 
     Private Sub bsParticipantRX_PositionChanged(ByVal sender As Object, ByVal e As EventArgs) Handles bsParticipantRX.PositionChanged
+        ' Mono raises PositionChanged while InitializeComponent sets AllowNew, before the presenter is injected.
+        If _presenter Is Nothing Then Return
         If _currentItem IsNot Nothing AndAlso _pkgSize = 3 Then
             _presenter.SyncFoodDatasets(_currentItem)
         End If

@@ -408,9 +408,9 @@ Namespace Microsoft.Practices.CompositeUI
         ''' <summary>
         ''' Runs a reflection call and rethrows the callee's own exception.
         ''' </summary>
-        Friend Shared Function Unwrap(call As Func(Of Object)) As Object
+        Friend Shared Function Unwrap(reflectionCall As Func(Of Object)) As Object
             Try
-                Return call()
+                Return reflectionCall()
             Catch ex As TargetInvocationException
                 ExceptionDispatchInfo.Capture(ex.InnerException).Throw()
                 Return Nothing

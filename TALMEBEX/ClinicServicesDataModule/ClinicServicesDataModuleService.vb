@@ -1,0 +1,291 @@
+Imports System.IO
+Imports System.Reflection
+Imports Newtonsoft.Json
+Imports Newtonsoft.Json.Serialization
+Imports TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities
+Imports TALMEBEX.ClinicServicesDataModule.Interface.Services
+Imports TALMEBEX.CodeController.Interface.Services
+Imports TALMEBEX.FoodRuleController.Interface.Services
+Imports TALMEBEX.Infrastructure.Interface.BusinessEntities
+
+Namespace TALMEBEX.ClinicServicesDataModule
+
+    ''' <summary>
+    ''' The clinic data module over the family data file (Family.json in the data folder): the
+    ''' benefit family is read at construction and on RefreshFamily, and written back by
+    ''' SaveBenefitFamily. Food package tables are kept with the FoodPackageDataSet converter.
+    ''' </summary>
+    Public Class ClinicServicesDataModuleService
+        Implements IClinicServicesDataModuleService
+
+#Region " Constants "
+
+        Private Const FamilyFile As String = "Family.json"
+        ''' <summary>Code table of the breastfeeding levels.</summary>
+        Private Const BFLevelCodeTable As Integer = 34
+
+#End Region
+
+#Region " Member Variables "
+
+        ''' <summary>Read and write alike: only properties with a public setter are kept.</summary>
+        Private Shared ReadOnly _settings As New JsonSerializerSettings With {
+            .Converters = {New FoodPackageDataSet()},
+            .ContractResolver = New StoredPropertiesResolver(),
+            .DateParseHandling = DateParseHandling.DateTimeOffset,
+            .NullValueHandling = NullValueHandling.Ignore,
+            .Formatting = Formatting.Indented}
+
+        Private ReadOnly _familyPath As String
+        Private ReadOnly _foodRuleService As IFoodRuleService
+        Private ReadOnly _codeService As ICodeService
+        Private _benefitFamily As cBenefitFamily
+        Private _currentParticipant As cParticipant
+        Private _currentParticipantRx As cParticipantRX
+        Private _showingOverAgeAndDeceased As Boolean
+
+#End Region
+
+#Region " Constructors "
+
+        ''' <summary>
+        ''' Reads dataFolder\Family.json. The food rules are attached to every package; the code
+        ''' service gives the breastfeeding level texts (table 34).
+        ''' </summary>
+        Public Sub New(ByVal dataFolder As String, ByVal foodRuleService As IFoodRuleService, ByVal codeService As ICodeService)
+            _familyPath = Path.Combine(dataFolder, FamilyFile)
+            _foodRuleService = foodRuleService
+            _codeService = codeService
+            RefreshFamily()
+        End Sub
+
+#End Region
+
+#Region " Properties "
+
+        Public ReadOnly Property BenefitFamily As cBenefitFamily Implements IClinicServicesDataModuleService.BenefitFamily
+            Get
+                Return _benefitFamily
+            End Get
+        End Property
+
+        Public Property CurrentParticipant As cParticipant Implements IClinicServicesDataModuleService.CurrentParticipant
+            Get
+                Return _currentParticipant
+            End Get
+            Set(ByVal value As cParticipant)
+                _currentParticipant = value
+            End Set
+        End Property
+
+        Public Property CurrentParticipantRx As cParticipantRX Implements IClinicServicesDataModuleService.CurrentParticipantRx
+            Get
+                Return _currentParticipantRx
+            End Get
+            Set(ByVal value As cParticipantRX)
+                _currentParticipantRx = value
+                If value IsNot Nothing Then
+                    _currentParticipant = If(_benefitFamily.AllParticipants.FirstOrDefault(Function(p) p.ID = value.Part_ID), _currentParticipant)
+                End If
+            End Set
+        End Property
+
+        ''' <summary>The income family of the current participant, Nothing when it has none.</summary>
+        Public ReadOnly Property CurrentIncomeFamily As cIncomeFamily Implements IClinicServicesDataModuleService.CurrentIncomeFamily
+            Get
+                Dim membership As cParticipantIncFamily = _currentParticipant?.CurrentParticipantIncFamily
+                Return If(membership Is Nothing, Nothing, _benefitFamily.GetIncomeFamily(membership.IncF_ID))
+            End Get
+        End Property
+
+        Public ReadOnly Property FIFoodItems As ClientList(Of cFIFoodItem) Implements IClinicServicesDataModuleService.FIFoodItems
+            Get
+                Return New ClientList(Of cFIFoodItem)(_benefitFamily.AllParticipants.SelectMany(Function(p) p.cParticipantEBTIssuanceList).SelectMany(Function(i) i.cFIFoodItemList))
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Switches the family's current participants; a current participant no longer among them
+        ''' gives way to the first one.
+        ''' </summary>
+        Public Property ShowingOverAgeAndDeceased As Boolean Implements IClinicServicesDataModuleService.ShowingOverAgeAndDeceased
+            Get
+                Return _showingOverAgeAndDeceased
+            End Get
+            Set(ByVal value As Boolean)
+                _showingOverAgeAndDeceased = value
+                _benefitFamily.ShowingOverAgeAndDeceased = value
+                Dim current As ClientList(Of cParticipant) = _benefitFamily.CurrentParticipants
+                If Not current.Contains(_currentParticipant) Then _currentParticipant = current.FirstOrDefault()
+            End Set
+        End Property
+
+#End Region
+
+#Region " Public Methods "
+
+        ''' <summary>
+        ''' Sets each participant's current breastfeeding text and each package's level text.
+        ''' </summary>
+        Public Sub AssignBFLevelDescription() Implements IClinicServicesDataModuleService.AssignBFLevelDescription
+            For Each participant As cParticipant In _benefitFamily.AllParticipants
+                participant.BreastfeedingDescription = BFLevelText(participant.GetBFLevel(Date.Today, Date.Today, Date.Today))
+                For Each rx As cParticipantRX In participant.cParticipantRXList
+                    TryAssignBFLevelDescription(participant, rx)
+                Next
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' The package shows the breastfeeding level of its first issuance period; children have
+        ''' none. Nothing is done without a participant or a package.
+        ''' </summary>
+        Public Sub TryAssignBFLevelDescription(ByVal participant As cParticipant, ByVal rx As cParticipantRX) Implements IClinicServicesDataModuleService.TryAssignBFLevelDescription
+            If participant Is Nothing OrElse rx Is Nothing Then Return
+            Dim periodStart, periodEnd As Date
+            DetermineIssuanceDates(rx.EffectiveBegDt.DateTime, periodStart, periodEnd)
+            Dim type As cParticipantType = If(participant.GetLatestParticipantType(periodEnd), participant.CurrentParticipantType)
+            Dim isChild As Boolean = type IsNot Nothing AndAlso type.ParticipantTypeCD.Trim = "C"
+            rx.BFLevelDescription = If(isChild, String.Empty, BFLevelText(participant.GetBFLevel(periodEnd, periodStart, periodEnd)))
+        End Sub
+
+        ''' <summary>
+        ''' The issuance period holding referenceDate: the calendar month, or with a floating day
+        ''' above 1 the month from that day (the month's last day when shorter). Example: floating
+        ''' day 15 and 10 March give 15 February to 14 March.
+        ''' </summary>
+        Public Sub DetermineIssuanceDates(ByVal referenceDate As Date, ByRef periodStart As Date, ByRef periodEnd As Date) Implements IClinicServicesDataModuleService.DetermineIssuanceDates
+            Dim dayNr As Integer = Math.Max(1, _benefitFamily.FamilyFloatingDayToUse())
+            Dim startIn As Func(Of Date, Date) = Function(d) New Date(d.Year, d.Month, Math.Min(dayNr, Date.DaysInMonth(d.Year, d.Month)))
+            periodStart = startIn(referenceDate)
+            If periodStart > referenceDate.Date Then periodStart = startIn(referenceDate.AddMonths(-1))
+            periodEnd = startIn(periodStart.AddMonths(1)).AddDays(-1)
+        End Sub
+
+        Public Function CreateParticipantRxs(ByVal addExtraMonth As Boolean) As Dictionary(Of String, Dictionary(Of Date, Boolean)) Implements IClinicServicesDataModuleService.CreateParticipantRxs
+            Throw New NotImplementedException("Add, edit, copy, delete, save and close food packages")
+        End Function
+
+        ''' <summary>
+        ''' Gives newRx copies of oldRx's food containers and of the documents they reference (new
+        ''' IDs, on newRx), and points newRx's food rows at the copied documents. doBeforeSave: the
+        ''' copy is made before newRx is first saved, so every copy is a new record.
+        ''' </summary>
+        Public Sub CopyRXProdContainerMedDoc(ByVal newRx As cParticipantRX, ByVal oldRx As cParticipantRX, ByVal doBeforeSave As Boolean) Implements IClinicServicesDataModuleService.CopyRXProdContainerMedDoc
+            Dim docIDs As New Dictionary(Of Guid, Guid)
+            For Each container As cParticipantRXProdContainer In oldRx.cParticipantRxProdContainerList
+                Dim copy As cParticipantRXProdContainer = container.Copy(newRx.ID)
+                If copy.MedDoc_ID.HasValue AndAlso copy.MedDoc_ID.Value <> Guid.Empty Then
+                    Dim oldDocID As Guid = copy.MedDoc_ID.Value
+                    If Not docIDs.ContainsKey(oldDocID) Then
+                        Dim doc As cMedicalDocumentation = oldRx.cMedicalDocumentationList.FirstOrDefault(Function(d) d.ID = oldDocID)
+                        If doc IsNot Nothing Then
+                            Dim newDoc As cMedicalDocumentation = doc.Copy(newRx.ID)
+                            newRx.cMedicalDocumentationList.Add(newDoc)
+                            docIDs(oldDocID) = newDoc.ID
+                        End If
+                    End If
+                    If docIDs.ContainsKey(oldDocID) Then copy.MedDoc_ID = docIDs(oldDocID)
+                End If
+                newRx.cParticipantRxProdContainerList.Add(copy)
+            Next
+            For Each ds As DataSet In {newRx.RxFoodPackage, newRx.TwoThirdRxFoodPackage, newRx.OneThirdRxFoodPackage}
+                If ds Is Nothing Then Continue For
+                For Each row As DataRow In ds.Tables(0).Rows
+                    If row.RowState <> DataRowState.Deleted AndAlso Not row.IsNull("MedDocID") AndAlso docIDs.ContainsKey(CType(row("MedDocID"), Guid)) Then
+                        row("MedDocID") = docIDs(CType(row("MedDocID"), Guid))
+                    End If
+                Next
+            Next
+        End Sub
+
+        Public Sub ProrateAndParseRxDataset(ByVal rx As cParticipantRX, ByVal rxDataset As DataSet, ByVal modelName As String, ByVal prorateOnly As Boolean) Implements IClinicServicesDataModuleService.ProrateAndParseRxDataset
+            Throw New NotImplementedException("Prorated views: Full, 2/3 and 1/3")
+        End Sub
+
+        ''' <summary>
+        ''' The current participant's demographics for the HIE request:
+        ''' &lt;ParticipantDemographics&gt; with FamilyID, ParticipantID, FirstName, LastName and
+        ''' BirthDate (yyyy-MM-dd). "" without a current participant.
+        ''' </summary>
+        Public Function PrepareParticipantDemograhicsForHIE() As String Implements IClinicServicesDataModuleService.PrepareParticipantDemograhicsForHIE
+            Dim participant As cParticipant = _currentParticipant
+            If participant Is Nothing Then Return String.Empty
+            Return New XElement("ParticipantDemographics",
+                                New XElement("FamilyID", _benefitFamily.FFFamilyID),
+                                New XElement("ParticipantID", participant.ID),
+                                New XElement("FirstName", participant.FirstName),
+                                New XElement("LastName", participant.LastName),
+                                New XElement("BirthDate", If(participant.BirthDtDate.HasValue, participant.BirthDtDate.Value.ToString("yyyy-MM-dd"), String.Empty))).ToString()
+        End Function
+
+        ''' <summary>
+        ''' Writes the whole family to the data file; the packages then count as saved (no longer
+        ''' new or changed, deleted rows and records dropped).
+        ''' </summary>
+        Public Function SaveBenefitFamily() As Boolean Implements IClinicServicesDataModuleService.SaveBenefitFamily
+            File.WriteAllText(_familyPath, JsonConvert.SerializeObject(_benefitFamily, _settings))
+            For Each participant As cParticipant In _benefitFamily.AllParticipants
+                participant.cParticipantRXDeletedList.Clear()
+                For Each rx As cParticipantRX In participant.cParticipantRXList
+                    rx.MarkSaved()
+                    For Each ds As DataSet In {rx.RxFoodPackage, rx.TwoThirdRxFoodPackage, rx.OneThirdRxFoodPackage}
+                        ds?.AcceptChanges()
+                    Next
+                Next
+            Next
+            Return True
+        End Function
+
+        ''' <summary>
+        ''' Reads the family from the data file, keeping the current participant when still shown.
+        ''' </summary>
+        Public Sub RefreshFamily() Implements IClinicServicesDataModuleService.RefreshFamily
+            Dim currentID As Guid? = _currentParticipant?.ID
+            _benefitFamily = JsonConvert.DeserializeObject(Of cBenefitFamily)(File.ReadAllText(_familyPath), _settings)
+            _benefitFamily.ShowingOverAgeAndDeceased = _showingOverAgeAndDeceased
+            For Each participant As cParticipant In _benefitFamily.AllParticipants
+                For Each rx As cParticipantRX In participant.cParticipantRXList
+                    rx.FoodRuleService = _foodRuleService
+                    rx.PartEBTIssuance = participant.cParticipantEBTIssuanceList.LastOrDefault(Function(i) i.PRx_ID = rx.ID)
+                Next
+            Next
+            Dim current As ClientList(Of cParticipant) = _benefitFamily.CurrentParticipants
+            _currentParticipant = If(current.FirstOrDefault(Function(p) currentID.HasValue AndAlso p.ID = currentID.Value), current.FirstOrDefault())
+            _currentParticipantRx = Nothing
+            AssignBFLevelDescription()
+        End Sub
+
+#End Region
+
+#Region " Private Methods "
+
+        ''' <summary>The text of a breastfeeding level; the code itself when table 34 lacks it.</summary>
+        Private Function BFLevelText(ByVal levelCd As String) As String
+            If String.IsNullOrEmpty(levelCd) Then Return String.Empty
+            Return If(_codeService.GetCodeDescription(BFLevelCodeTable, levelCd), levelCd)
+        End Function
+
+#End Region
+
+#Region " Nested Types "
+
+        ''' <summary>
+        ''' Leaves out read-only (computed or working) properties, so the file holds only the
+        ''' stored fields.
+        ''' </summary>
+        Private Class StoredPropertiesResolver
+            Inherits DefaultContractResolver
+
+            Protected Overrides Function CreateProperty(ByVal member As MemberInfo, ByVal memberSerialization As MemberSerialization) As JsonProperty
+                Dim prop As JsonProperty = MyBase.CreateProperty(member, memberSerialization)
+                If Not prop.Writable Then prop.ShouldSerialize = Function(o) False
+                Return prop
+            End Function
+        End Class
+
+#End Region
+
+    End Class
+
+End Namespace

@@ -1,0 +1,13 @@
+Namespace TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities.Custom
+
+    ''' <summary>
+    ''' A food benefit alert: the message number and text under a title, grouped by EntityId.
+    ''' </summary>
+    Public Class Alert
+        Public Property EntityId As Guid
+        Public Property Number As String
+        Public Property Title As String
+        Public Property Alert As String
+    End Class
+
+End Namespace

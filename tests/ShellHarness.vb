@@ -1,0 +1,88 @@
+Imports System.IO
+Imports System.Reflection
+Imports Microsoft.Practices.CompositeUI
+Imports Shell
+
+''' <summary>
+''' Starts the shell's own wiring on a temporary copy of the sample data, reaches the screen's
+''' controls by name, and answers message boxes.
+''' </summary>
+Public Class ShellHarness
+    Implements IDisposable
+
+    Public ReadOnly DataFolder As String
+    Public ReadOnly Form As ShellForm
+    Public ReadOnly Root As WorkItem
+    Public ReadOnly MessageBoxes As New List(Of String)
+
+    ''' <summary>
+    ''' Copies the sample data, lets the test change it, then builds the root work item.
+    ''' </summary>
+    Public Sub New(Optional ByVal changeData As Action(Of String) = Nothing)
+        DataFolder = Path.Combine(Path.GetTempPath(), "fp-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(DataFolder)
+        For Each file As String In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data"))
+            System.IO.File.Copy(file, Path.Combine(DataFolder, Path.GetFileName(file)))
+        Next
+        If changeData IsNot Nothing Then changeData(DataFolder)
+        Form = New ShellForm
+        Form.Show()
+        Root = ShellApplication.CreateRootWorkItem(DataFolder, Form)
+    End Sub
+
+    ''' <summary>
+    ''' Fires a menu node or command as the shell's menu does, answering message boxes with answer.
+    ''' </summary>
+    Public Function Open(ByVal topic As String, Optional ByVal answer As DialogResult = DialogResult.OK) As TALMEBEX.Food.FoodPackage.FoodPackageView
+        Answering(answer, Sub() Form.Fire(topic))
+        Application.DoEvents()
+        Return TryCast(Form.MainWorkspace.ActiveSmartPart, TALMEBEX.Food.FoodPackage.FoodPackageView)
+    End Function
+
+    ''' <summary>
+    ''' Runs action; any message box it shows is recorded (caption: text) and answered.
+    ''' </summary>
+    Public Sub Answering(ByVal answer As DialogResult, ByVal action As Action)
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick, Sub()
+                                   For Each open As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                       If open.GetType().Name.Contains("MessageBox") Then
+                                           MessageBoxes.Add(open.Text & ": " & CStr(Member(open, "msgbox_text")))
+                                           open.DialogResult = answer
+                                       End If
+                                   Next
+                               End Sub
+        timer.Start()
+        Try
+            action()
+        Finally
+            timer.Dispose()
+        End Try
+    End Sub
+
+    Public Shared Function Find(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
+        Return CType(parent.Controls.Find(name, True).Single(), T)
+    End Function
+
+    ''' <summary>
+    ''' Reads a non-public field or property (e.g. a designer's BindingSource) by name.
+    ''' </summary>
+    Public Shared Function Member(ByVal target As Object, ByVal name As String) As Object
+        Const flags As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
+        Dim type As Type = target.GetType()
+        While type IsNot Nothing
+            Dim prop As PropertyInfo = type.GetProperty(name, flags Or BindingFlags.DeclaredOnly)
+            If prop IsNot Nothing AndAlso prop.GetIndexParameters().Length = 0 Then Return prop.GetValue(target, Nothing)
+            Dim field As FieldInfo = type.GetField(name, flags Or BindingFlags.DeclaredOnly)
+            If field IsNot Nothing Then Return field.GetValue(target)
+            type = type.BaseType
+        End While
+        Return Nothing
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Form.Dispose()
+        Directory.Delete(DataFolder, True)
+    End Sub
+
+End Class
