@@ -154,7 +154,7 @@ Partial Public Class FoodPackageView
                         .HeaderText = "Direct"
                         .DataPropertyName = col.ColumnName
                         .Name = "colDirect"
-                        .Width = 48
+                        .Width = 50
                         .Resizable = DataGridViewTriState.True
                         .Visible = _presenter.SupportDirect
                         .MinimumWidth = 50

@@ -65,8 +65,9 @@ Partial Public Class FoodPackageView
             ' Returns Nothing after PrepareToClose or when there is no current prescription.
             ' Callers must check for that.
             If Not bsParticipantRX Is Nothing Then
-                If Not bsParticipantRX.Current Is Nothing Then
-                    rtnVal = CType(bsParticipantRX.Current, cParticipantRX)
+                ' Read by index: Mono's Current throws while Position is -1 with items listed.
+                If bsParticipantRX.Position >= 0 AndAlso bsParticipantRX.Position < bsParticipantRX.Count Then
+                    rtnVal = TryCast(bsParticipantRX(bsParticipantRX.Position), cParticipantRX)
                 End If
             End If
             Return rtnVal
@@ -273,8 +274,9 @@ Partial Public Class FoodPackageView
 
         If bsParticipant.Count > 0 Then
             _isAllowedRXIn = CurrentParticipant.isAllowedRxIn
-            bsParticipantRX.DataMember = "cParticipantRXList"
+            ' DataSource first: Mono refuses the DataMember while the designer's Type source is set.
             bsParticipantRX.DataSource = bsParticipant
+            bsParticipantRX.DataMember = "cParticipantRXList"
             ' AndAlso matters: CurrentParticipantRX is Nothing when the list is empty, so Count
             ' has to be tested first.
             NavigatorControl.NavigatorDeleteIsEnabled = (bsParticipantRX.Count > 0 AndAlso _canDelete AndAlso CurrentParticipantRX.EditableIn)

@@ -1,6 +1,7 @@
 Imports Microsoft.Practices.CompositeUI
 Imports Microsoft.Practices.CompositeUI.EventBroker
 Imports TALMEBEX.Infrastructure.Control
+Imports TALMEBEX.Infrastructure.Interface.BusinessEntities
 Imports TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities
 Imports TALMEBEX.ClinicServicesDataModule.Interface.Services
 
@@ -50,6 +51,7 @@ Namespace TALMEBEX.ClinicServicesDataModule
 
         Private _components As System.ComponentModel.IContainer
         Private _dataModuleService As IClinicServicesDataModuleService
+        Private _workItem As WorkItem
         ''' <summary>
         ''' True while the over-age switch is set from the data module, not by the user.
         ''' </summary>
@@ -57,17 +59,10 @@ Namespace TALMEBEX.ClinicServicesDataModule
 
 #End Region
 
-        ''' <summary>
-        ''' Fired when the user switches the over-age and deceased participants on or off; the
-        ''' screen's presenter then binds the header again.
-        ''' </summary>
-        <EventPublication("ShowOverAgeAndDeceased", PublicationScope.Global)>
-        Public Event ShowOverAgeAndDeceased As EventHandler
-
         Public Sub New()
             _components = New System.ComponentModel.Container()
             SuspendLayout()
-            bsParticipant = New BindingSource(_components) With {.DataSource = GetType(cParticipant)}
+            bsParticipant = New BindingSource(_components) With {.DataSource = New ClientList(Of cParticipant)}
             ttpLabels = New ToolTip(_components)
             pnlHeader = New Panel() With {.Name = "pnlHeader", .Dock = DockStyle.Top, .Height = 99, .BorderStyle = BorderStyle.FixedSingle}
             pnlHeader.SuspendLayout()
@@ -85,36 +80,39 @@ Namespace TALMEBEX.ClinicServicesDataModule
 
             ' Three rows of caption/value pairs in four columns.
             lblCategory = Caption("lblCategory", "Category:", 0, 0)
-            lblCategoryData = Data("lblCategoryData", "CategoryDescription", 0, 0, 145)
+            lblCategoryData = Data("lblCategoryData", "CategoryDescription", 0, 0, 140)
             lblDOB = Caption("lblDOB", "DOB:", 1, 0)
-            lblDOBData = Data("lblDOBData", "BirthDtDisplay", 1, 0, 70)
-            lblAgeData = Data("lblAgeData", "AgeDisplay", 1, 0, 60, 72)
+            lblDOBData = Data("lblDOBData", "BirthDtDisplay", 1, 0, 80)
+            lblAgeData = Data("lblAgeData", "AgeDisplay", 1, 0, 95, 82)
             lblWICStatus = Caption("lblWICStatus", "WIC Status:", 2, 0)
-            lblWICStatusData = Data("lblWICStatusData", "WICStatusDescription", 2, 0, 100)
+            lblWICStatusData = Data("lblWICStatusData", "WICStatusDescription", 2, 0, 82)
             lblCertEnd = Caption("lblCertEnd", "Cert End:", 3, 0)
-            lblCertEndData = Data("lblCertEndData", "CertEndDisplay", 3, 0, 100)
+            lblCertEndData = Data("lblCertEndData", "CertEndDisplay", 3, 0, 80)
             lblEDD = Caption("lblEDD", "EDD:", 0, 1)
-            lblEDDData = Data("lblEDDData", "EDDDisplay", 0, 1, 145)
+            lblEDDData = Data("lblEDDData", "EDDDisplay", 0, 1, 140)
             lblGAA = Caption("lblGAA", "Gest. Age:", 1, 1)
-            lblGAAData = Data("lblGAAData", "GestationalAgeDisplay", 1, 1, 130)
+            lblGAAData = Data("lblGAAData", "GestationalAgeDisplay", 1, 1, 177)
             lblWeeksGest = Caption("lblWeeksGest", "Weeks Gest.:", 2, 1)
-            lblWeeksGestData = Data("lblWeeksGestData", "WeeksGestationDisplay", 2, 1, 100)
+            lblWeeksGestData = Data("lblWeeksGestData", "WeeksGestationDisplay", 2, 1, 82)
             lblLastFB = Caption("lblLastFB", "Last FB:", 3, 1)
-            lblLastFBData = Data("lblLastFBData", "LastFBDisplay", 3, 1, 100)
-            Caption("lblBFDescription", "Breastfeeding:", 0, 2)
-            lblBFDescriptionData = Data("lblBFDescriptionData", "BreastfeedingDescription", 0, 2, 145)
+            lblLastFBData = Data("lblLastFBData", "LastFBDisplay", 3, 1, 80)
+            Caption("lblBFDescription", "BF Status:", 0, 2)
+            lblBFDescriptionData = Data("lblBFDescriptionData", "BreastfeedingDescription", 0, 2, 140)
 
             ' Indicator badges. Only the foster flag has data here; the others stay hidden.
-            Dim indicators As Label() = {Indicator("lblFMInd", "FM", 0), Indicator("lblFosterInd", "FC", 1), Indicator("lblHighRiskInd", "HR", 2),
-                                         Indicator("lblSpecialNeedsInd", "SN", 3), Indicator("lblInterpreterInd", "INT", 4), Indicator("lblBreastPumpInd", "BP", 5),
-                                         Indicator("lblBloodWorkInd", "BW", 6), Indicator("lblMiscarriageInd", "MC", 7)}
-            lblFMInd = indicators(0) : lblFosterInd = indicators(1) : lblHighRiskInd = indicators(2) : lblSpecialNeedsInd = indicators(3)
-            lblInterpreterInd = indicators(4) : lblBreastPumpInd = indicators(5) : lblBloodWorkInd = indicators(6) : lblMiscarriageInd = indicators(7)
+            lblFMInd = Indicator("lblFMInd", "FM", 0)
+            lblFosterInd = Indicator("lblFosterInd", "FC", 1)
+            lblHighRiskInd = Indicator("lblHighRiskInd", "HR", 2)
+            lblSpecialNeedsInd = Indicator("lblSpecialNeedsInd", "SN", 3)
+            lblInterpreterInd = Indicator("lblInterpreterInd", "INT", 4)
+            lblBreastPumpInd = Indicator("lblBreastPumpInd", "BP", 5)
+            lblBloodWorkInd = Indicator("lblBloodWorkInd", "BW", 6)
+            lblMiscarriageInd = Indicator("lblMiscarriageInd", "MC", 7)
             lblFosterInd.Visible = True
             lblFosterInd.DataBindings.Add(New WicBinding("Visible", bsParticipant, "IsFosterChild", True, DataSourceUpdateMode.Never))
 
-            chkShowOverAgeDeceased = New CheckBox() With {.Name = "chkShowOverAgeDeceased", .Text = "Show over-age/deceased", .Location = New Point(616, 74),
-                                                          .Size = New Size(178, 20), .UseVisualStyleBackColor = True}
+            chkShowOverAgeDeceased = New CheckBox() With {.Name = "chkShowOverAgeDeceased", .Text = "Show over-age/deceased", .Location = New Point(_columnX(2) + 20, 74),
+                                                          .Size = New Size(200, 20), .UseVisualStyleBackColor = True}
             pnlHeader.Controls.Add(chkShowOverAgeDeceased)
 
             baseNavigatorUserControl = New NavigatorUserControl() With {.Name = "baseNavigatorUserControl", .Location = New Point(0, 101), .Size = New Size(800, 25)}
@@ -126,11 +124,14 @@ Namespace TALMEBEX.ClinicServicesDataModule
             Controls.AddRange(New Control() {baseNavigatorUserControl, txtFocus, lblModifiedUser, lblmodifiedDate, pnlHeader})
             pnlHeader.ResumeLayout(False)
             ResumeLayout(False)
+            ' Set here so the header's bindings attach now: Mono gives a form hosted in a workspace
+            ' (not top level) a binding context without telling the controls nested in its panels.
+            BindingContext = New BindingContext()
         End Sub
 
 #Region " Header Layout "
 
-        Private Shared ReadOnly _columnX As Integer() = {2, 226, 437, 616}
+        Private Shared ReadOnly _columnX As Integer() = {2, 222, 478, 640}
 
         Private Function Caption(ByVal name As String, ByVal text As String, ByVal column As Integer, ByVal row As Integer) As Label
             Dim lbl As New Label() With {.Name = name, .Text = text, .Location = New Point(_columnX(column), 30 + row * 22), .Size = New Size(75, 20),
@@ -171,6 +172,16 @@ Namespace TALMEBEX.ClinicServicesDataModule
         Public WriteOnly Property DataModuleService() As IClinicServicesDataModuleService
             Set(ByVal value As IClinicServicesDataModuleService)
                 _dataModuleService = value
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' The screen's work item, injected; the over-age switch fires its topic there.
+        ''' </summary>
+        <ServiceDependency()>
+        Public WriteOnly Property WorkItem() As WorkItem
+            Set(ByVal value As WorkItem)
+                _workItem = value
             End Set
         End Property
 
@@ -215,7 +226,9 @@ Namespace TALMEBEX.ClinicServicesDataModule
         ''' <summary>
         ''' Binds the header to the family's current participants (the data module leaves out
         ''' over-age and deceased ones unless they are switched on). The data module's current
-        ''' participant stays current when it is in the list.
+        ''' participant stays current when it is in the list. The list is refilled item by item:
+        ''' Mono's BindingSource, given a whole new list while empty, reports position -1 with
+        ''' items present, and handlers reading Current then fail.
         ''' </summary>
         Protected Sub BindParticipantData()
             If _dataModuleService Is Nothing OrElse _dataModuleService.BenefitFamily Is Nothing Then Return
@@ -223,9 +236,11 @@ Namespace TALMEBEX.ClinicServicesDataModule
             _settingToggle = True
             chkShowOverAgeDeceased.Checked = _dataModuleService.ShowingOverAgeAndDeceased
             _settingToggle = False
-            ' A detail source chained to bsParticipant reads the old position in the new list.
-            If bsParticipant.Count > 0 Then bsParticipant.Position = 0
-            bsParticipant.DataSource = _dataModuleService.BenefitFamily.CurrentParticipants
+            bsParticipant.Clear()
+            For Each participant As cParticipant In _dataModuleService.BenefitFamily.CurrentParticipants
+                bsParticipant.Add(participant)
+            Next
+            bsParticipant.ResetBindings(False)
             Dim index As Integer = If(current Is Nothing, -1, bsParticipant.IndexOf(current))
             If index > 0 Then bsParticipant.Position = index
             bngPrimary.ResetCurrent()
@@ -238,10 +253,16 @@ Namespace TALMEBEX.ClinicServicesDataModule
             If _dataModuleService IsNot Nothing AndAlso CurrentParticipant IsNot Nothing Then _dataModuleService.CurrentParticipant = CurrentParticipant
         End Sub
 
+        ''' <summary>
+        ''' The switch goes to the data module, then the "ShowOverAgeAndDeceased" topic tells the
+        ''' screen's presenter to bind the header again. The topic is fired through the work item,
+        ''' not by an event publication: the module takes its views out of SmartParts once shown,
+        ''' which unwires their publications.
+        ''' </summary>
         Private Sub chkShowOverAgeDeceased_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles chkShowOverAgeDeceased.CheckedChanged
             If _settingToggle OrElse _dataModuleService Is Nothing Then Return
             _dataModuleService.ShowingOverAgeAndDeceased = chkShowOverAgeDeceased.Checked
-            RaiseEvent ShowOverAgeAndDeceased(Me, System.EventArgs.Empty)
+            If _workItem IsNot Nothing Then _workItem.EventTopics("ShowOverAgeAndDeceased").Fire(Me, System.EventArgs.Empty, _workItem, PublicationScope.Global)
         End Sub
 
 #End Region

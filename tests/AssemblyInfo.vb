@@ -1,0 +1,2 @@
+' The screens share one WinForms message loop and libgdiplus: tests run one at a time.
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
