@@ -76,6 +76,25 @@ Namespace TALMEBEX.Infrastructure.Control
             If Not e.Cancel Then RowEditing = e.RowIndex
         End Sub
 
+        ''' <summary>
+        ''' A combo box column shows its DisplayMember for the cell's value (Mono's cells show the
+        ''' value itself).
+        ''' </summary>
+        Protected Overrides Sub OnCellFormatting(ByVal e As DataGridViewCellFormattingEventArgs)
+            Dim column As DataGridViewComboBoxColumn = TryCast(Columns(e.ColumnIndex), DataGridViewComboBoxColumn)
+            Dim items As IList = If(column Is Nothing, Nothing, TryCast(column.DataSource, IList))
+            If items IsNot Nothing AndAlso Not String.IsNullOrEmpty(column.ValueMember) AndAlso e.Value IsNot Nothing Then
+                For Each item As Object In items
+                    If Object.Equals(CallByName(item, column.ValueMember, CallType.Get), e.Value) Then
+                        e.Value = CallByName(item, column.DisplayMember, CallType.Get)
+                        e.FormattingApplied = True
+                        Exit For
+                    End If
+                Next
+            End If
+            MyBase.OnCellFormatting(e)
+        End Sub
+
         Protected Overrides Sub OnDataSourceChanged(ByVal e As EventArgs)
             RowEditing = -1
             MyBase.OnDataSourceChanged(e)
