@@ -33,11 +33,13 @@ Namespace TALMEBEX.FoodRuleController
 #Region " Constructor "
 
         ''' <summary>
-        ''' Reads FoodRules.json; each container takes its product's ID and food category.
+        ''' Reads FoodRules.json; each container takes its product's ID and food category. Without
+        ''' the file the rules are empty, and the cache service reports the data not available.
         ''' </summary>
         Public Sub New(ByVal dataFolder As String)
             Dim settings As New JsonSerializerSettings With {.Converters = {New FoodPackageDataSet()}}
-            _data = JsonConvert.DeserializeObject(Of FoodRuleData)(File.ReadAllText(Path.Combine(dataFolder, "FoodRules.json")), settings)
+            Dim file As String = Path.Combine(dataFolder, "FoodRules.json")
+            _data = If(IO.File.Exists(file), JsonConvert.DeserializeObject(Of FoodRuleData)(IO.File.ReadAllText(file), settings), New FoodRuleData)
             For Each product As cProductReadOnly In _data.Products
                 For Each container As cProdContainerReadOnly In product.cProdContainerReadOnlyList
                     container.Prod_ID = product.ID

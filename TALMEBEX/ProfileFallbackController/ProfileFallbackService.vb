@@ -25,7 +25,8 @@ Namespace TALMEBEX.ProfileFallbackController
         Private ReadOnly _fallbacks As List(Of Fallback)
 
         Public Sub New(ByVal dataFolder As String)
-            _fallbacks = JsonConvert.DeserializeObject(Of FallbackData)(File.ReadAllText(Path.Combine(dataFolder, "FoodRules.json"))).ProfileFallbacks
+            Dim rules As String = Path.Combine(dataFolder, "FoodRules.json")
+            _fallbacks = If(File.Exists(rules), JsonConvert.DeserializeObject(Of FallbackData)(File.ReadAllText(rules)).ProfileFallbacks, New List(Of Fallback))
         End Sub
 
         Public Function GetProfileFallback(ByVal ageMonths As Integer) As (Integer, Integer) Implements IProfileFallbackService.GetProfileFallback
