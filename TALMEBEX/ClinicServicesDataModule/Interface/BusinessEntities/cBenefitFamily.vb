@@ -37,8 +37,11 @@ Namespace TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities
 
 #Region " Public Methods "
 
+        ''' <summary>
+        ''' The floating day in the current month: its last day when the month is shorter.
+        ''' </summary>
         Public Function FamilyFloatingDayToUse() As Integer
-            Return FloatingDayNr
+            Return Math.Min(FloatingDayNr, Date.DaysInMonth(Date.Today.Year, Date.Today.Month))
         End Function
 
         ''' <summary>
