@@ -28,9 +28,6 @@ Namespace TALMEBEX.CSViewModule
         <EventPublication(EventTopicNames.FoodBenefitsAlerts, PublicationScope.Global)> _
         Public Event FoodBenefitsAlertsChanged As EventHandler(Of EventArgs(Of String()))
 
-        <EventPublication("UpdateFamilyAlerts", PublicationScope.Global)> _
-        Public Event FamilyAlertsUpdated As EventHandler(Of EventArgs(Of FamilyAlertUpdateData))
-
 #End Region
 
 #Region " Member Variables "
@@ -65,7 +62,15 @@ Namespace TALMEBEX.CSViewModule
             RaiseEvent SystemMessagesChanged(Me, New EventArgs(Of String())(New String() {}))
         End Sub
 
+        ''' <summary>
+        ''' Shows the alerts in the shell's alert area, filling the text of those made without it
+        ''' from their message and parameters.
+        ''' </summary>
         Public Sub ShowFoodBenefitsAlerts(ByVal alerts As ClientList(Of Alert))
+            Dim messages As IErrorMessageService = WorkItem.Services.Get(Of IErrorMessageService)(True)
+            For Each alert As Alert In alerts.Where(Function(a) a.Alert Is Nothing)
+                alert.Alert = String.Format(messages.GetErrorMessage(CInt(alert.Number)).PublicErrorDc, If(alert.Parameters, New String() {}))
+            Next
             _alerts = New ClientList(Of Alert)(alerts)
             AddFoodBenefitsAlerts()
         End Sub
@@ -84,10 +89,11 @@ Namespace TALMEBEX.CSViewModule
         End Sub
 
         ''' <summary>
-        ''' Tells whoever shows the family's alerts which of them to update.
+        ''' Refreshes the family's alerts in the shell's alert area; the screen's food benefit
+        ''' alerts are the only family alerts kept here, so only Food refreshes anything.
         ''' </summary>
         Public Sub UpdateFamilyAlerts(ByVal what As FamilyAlertUpdateData)
-            RaiseEvent FamilyAlertsUpdated(Me, New EventArgs(Of FamilyAlertUpdateData)(what))
+            If what.HasFlag(FamilyAlertUpdateData.Food) Then AddFoodBenefitsAlerts()
         End Sub
 
         Public Sub DisplayPackageSwitchingChanges(ByVal changes As Dictionary(Of String, Dictionary(Of Date, Boolean)))
@@ -184,10 +190,14 @@ Namespace TALMEBEX.CSViewModule
             If IsActive Then OnCloseView()
         End Sub
 
+        ''' <summary>
+        ''' Reads the family again; a participant-header screen shows the new participants first.
+        ''' </summary>
         <EventSubscription(CommandNames.Refresh, Thread:=ThreadOption.UserInterface)> _
         Public Sub OnRefresh(ByVal sender As Object, ByVal e As EventArgs)
             If Not IsActive Then Return
             WorkItem.Services.Get(Of IClinicServicesDataModuleService)(True).RefreshFamily()
+            TryCast(CObj(View), ClinicServicesDataModule.BaseClass_ParticipantHeader_Navigator_Form)?.BindParticipantData()
             OnRefreshFamily()
         End Sub
 

@@ -230,7 +230,7 @@ Namespace TALMEBEX.ClinicServicesDataModule
         ''' Mono's BindingSource, given a whole new list while empty, reports position -1 with
         ''' items present, and handlers reading Current then fail.
         ''' </summary>
-        Protected Sub BindParticipantData()
+        Protected Friend Sub BindParticipantData()
             If _dataModuleService Is Nothing OrElse _dataModuleService.BenefitFamily Is Nothing Then Return
             Dim current As cParticipant = _dataModuleService.CurrentParticipant
             _settingToggle = True
@@ -247,9 +247,12 @@ Namespace TALMEBEX.ClinicServicesDataModule
         End Sub
 
         ''' <summary>
-        ''' The participant shown is the data module's current participant.
+        ''' The participant shown is the data module's current participant. The screen's records
+        ''' go back to the first one first (this runs before they follow the participant): Mono
+        ''' keeps their old position in the new participant's list and fails when that is shorter.
         ''' </summary>
         Private Sub bsParticipant_CurrentChanged(ByVal sender As Object, ByVal e As EventArgs) Handles bsParticipant.CurrentChanged, bsParticipant.PositionChanged
+            If NavigatorControl.BindingSource IsNot Nothing AndAlso NavigatorControl.BindingSource.Position > 0 Then NavigatorControl.BindingSource.Position = 0
             If _dataModuleService IsNot Nothing AndAlso CurrentParticipant IsNot Nothing Then _dataModuleService.CurrentParticipant = CurrentParticipant
         End Sub
 

@@ -5,6 +5,7 @@ Imports Newtonsoft.Json.Serialization
 Imports TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities
 Imports TALMEBEX.ClinicServicesDataModule.Interface.Services
 Imports TALMEBEX.CodeController.Interface.Services
+Imports TALMEBEX.FoodRuleController.Interface.BusinessEntities
 Imports TALMEBEX.FoodRuleController.Interface.Services
 Imports TALMEBEX.Infrastructure.Interface.BusinessEntities
 
@@ -23,6 +24,8 @@ Namespace TALMEBEX.ClinicServicesDataModule
         Private Const FamilyFile As String = "Family.json"
         ''' <summary>Code table of the breastfeeding levels.</summary>
         Private Const BFLevelCodeTable As Integer = 34
+        ''' <summary>The staff ID of packages the system creates.</summary>
+        Private Shared ReadOnly SystemStaffID As New Guid("00000000-0000-0000-0000-000000000001")
 
 #End Region
 
@@ -162,8 +165,33 @@ Namespace TALMEBEX.ClinicServicesDataModule
             periodEnd = startIn(periodStart.AddMonths(1)).AddDays(-1)
         End Sub
 
+        ''' <summary>
+        ''' Creates the packages the participants (not over age or deceased) are due because their
+        ''' profile changed. The new package would begin today or, with addExtraMonth (this period is
+        ''' already issued), on the next period's first day. A participant whose latest package
+        ''' began before that and still runs, and whose profile for the new package's period differs
+        ''' from that package's, gets a system-made package of the new profile's default model, and
+        ''' the latest package ends the day before; a locked latest package (LockUseofPkgIn) is left
+        ''' as it is. Result: participant name -> new package date -> True when created, False when
+        ''' locked.
+        ''' </summary>
         Public Function CreateParticipantRxs(ByVal addExtraMonth As Boolean) As Dictionary(Of String, Dictionary(Of Date, Boolean)) Implements IClinicServicesDataModuleService.CreateParticipantRxs
-            Throw New NotImplementedException("Add, edit, copy, delete, save and close food packages")
+            Dim results As New Dictionary(Of String, Dictionary(Of Date, Boolean))
+            Dim periodStart, periodEnd As Date
+            DetermineIssuanceDates(Date.Today, periodStart, periodEnd)
+            Dim begin As Date = If(addExtraMonth, periodEnd.AddDays(1), Date.Today)
+            For Each participant As cParticipant In _benefitFamily.AllParticipants.Where(Function(p) Not (p.IsOverAge OrElse p.IsDeceased))
+                Dim latest As cParticipantRX = participant.cParticipantRXList.Where(Function(r) Not r.DuplicateIn).OrderBy(Function(r) r.EffectiveBegDt).LastOrDefault()
+                If latest Is Nothing OrElse latest.EffectiveBegDt.Date >= begin OrElse (latest.EffectiveEndDt.HasValue AndAlso latest.EffectiveEndDt.Value.Date < begin) Then Continue For
+                Dim profile As cPProfileReadOnly = ProfileFor(participant, begin, latest.SpecialDietIn)
+                If profile Is Nothing OrElse latest.PPro_ID.Equals(profile.ID) Then Continue For
+                If Not latest.LockUseofPkgIn Then
+                    participant.cParticipantRXList.Add(NewSystemPackage(participant, profile, begin))
+                    latest.EffectiveEndDt = New DateTimeOffset(begin.AddDays(-1))
+                End If
+                results(participant.FullNameFirstNameFirst) = New Dictionary(Of Date, Boolean) From {{begin, Not latest.LockUseofPkgIn}}
+            Next
+            Return results
         End Function
 
         ''' <summary>
@@ -199,8 +227,46 @@ Namespace TALMEBEX.ClinicServicesDataModule
             Next
         End Sub
 
+        ''' <summary>
+        ''' Prorates the full package rxDataset into new 2/3 and 1/3 tables of rx: copies of it (the
+        ''' same rows in the same order, deleted ones included, Total by its expression) whose FI
+        ''' quantities come from FoodBenefitsProration; as in the presenter, formula and medical-food
+        ''' rows are prorated without mixing (mixCheck False) when the package has more than one row
+        ''' and Food.FormulaMixedFIs is not yes. Unless prorateOnly, the full table is then parsed
+        ''' into rx's stored form: one container per live food row, keyed by ItemID and
+        ''' ContainerDuplicationNr (the row's index when empty), with its Month, Direct and MedDocID;
+        ''' containers without a row are dropped (saved ones to the deleted list); rx takes
+        ''' modelName as Name when it is not empty and is marked DataSetChanged.
+        ''' </summary>
         Public Sub ProrateAndParseRxDataset(ByVal rx As cParticipantRX, ByVal rxDataset As DataSet, ByVal modelName As String, ByVal prorateOnly As Boolean) Implements IClinicServicesDataModuleService.ProrateAndParseRxDataset
-            Throw New NotImplementedException("Prorated views: Full, 2/3 and 1/3")
+            Dim mixedParam = New Global.TALMEBEX.SystemParameterController.SystemParameterService(Path.GetDirectoryName(_familyPath)).GetSystemParameter("Food.FormulaMixedFIs")
+            Dim noMixIDs As New List(Of Guid)
+            If mixedParam Is Nothing OrElse If(mixedParam.CharacterValue, String.Empty).Trim.ToLower <> "yes" Then
+                noMixIDs = _foodRuleService.GetFoodCategories(False, False).Where(Function(c) c.FormulaIn OrElse c.MedicalFoodIn.GetValueOrDefault()).Select(Function(c) c.ID).ToList()
+            End If
+            rx.TwoThirdRxFoodPackage = ProratedPackage(rxDataset, 2, noMixIDs)
+            rx.OneThirdRxFoodPackage = ProratedPackage(rxDataset, 1, noMixIDs)
+            If prorateOnly Then Return
+
+            If Not String.IsNullOrEmpty(modelName) Then rx.Name = modelName
+            Dim kept As New List(Of cParticipantRXProdContainer)
+            Dim rows As DataRowCollection = rxDataset.Tables(0).Rows
+            For i As Integer = 0 To rows.Count - 1
+                Dim row As DataRow = rows(i)
+                If row.RowState = DataRowState.Deleted OrElse row.IsNull("ItemID") OrElse CType(row("ItemID"), Guid) = Guid.Empty Then Continue For
+                Dim itemID As Guid = CType(row("ItemID"), Guid)
+                Dim dupNr As Long = If(row.IsNull("ContainerDuplicationNr"), i, CLng(row("ContainerDuplicationNr")))
+                Dim container As cParticipantRXProdContainer = rx.cParticipantRxProdContainerList.FirstOrDefault(Function(c) c.PCon_ID = itemID AndAlso c.ContainerDuplicationNr.GetValueOrDefault() = dupNr AndAlso Not kept.Contains(c))
+                If container Is Nothing Then container = New cParticipantRXProdContainer(rx.ID, itemID) With {.ContainerDuplicationNr = dupNr}
+                container.OddEvenCd = If(row.IsNull("Month"), String.Empty, CStr(row("Month")))
+                container.DirectShipIn = Not row.IsNull("Direct") AndAlso CBool(row("Direct"))
+                container.MedDoc_ID = If(row.IsNull("MedDocID") OrElse CType(row("MedDocID"), Guid) = Guid.Empty, CType(Nothing, Guid?), CType(row("MedDocID"), Guid))
+                kept.Add(container)
+            Next
+            rx.cParticipantRxProdContainerDeletedList.AddRange(rx.cParticipantRxProdContainerList.Where(Function(c) Not c.isNew AndAlso Not kept.Contains(c)))
+            rx.cParticipantRxProdContainerList.Clear()
+            rx.cParticipantRxProdContainerList.AddRange(kept)
+            rx.DataSetChanged = True
         End Sub
 
         ''' <summary>
@@ -260,10 +326,84 @@ Namespace TALMEBEX.ClinicServicesDataModule
 
 #Region " Private Methods "
 
+        ''' <summary>
+        ''' A copy of the full package with each live row's FI quantities prorated to level (2 or
+        ''' 1 of 3); an FI prorated to nothing is left empty. Rows in a noMixIDs category are
+        ''' prorated without mixing when the package has more than one row.
+        ''' </summary>
+        Private Function ProratedPackage(ByVal full As DataSet, ByVal level As Byte, ByVal noMixIDs As List(Of Guid)) As DataSet
+            Dim result As DataSet = full.Copy()
+            Dim table As DataTable = result.Tables(0)
+            FoodPackageDataSet.SetTotalExpression(table)
+            Dim firstFI As Integer = FoodPackageDataSet.FixedColumns.Length
+            For Each row As DataRow In table.Rows
+                If row.RowState = DataRowState.Deleted Then Continue For
+                Dim proration As New Global.TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities.Custom.FoodBenefitsProration(level, _foodRuleService)
+                Dim index As Integer = proration.PopulateProrationFoodItem(If(row.IsNull("ItemID"), Guid.Empty, CType(row("ItemID"), Guid)), CDec(row("Total")),
+                                                                           Not row.IsNull("CVV") AndAlso CBool(row("CVV")), Not row.IsNull("Direct") AndAlso CBool(row("Direct")))
+                For col As Integer = firstFI To table.Columns.Count - 1
+                    proration.FoodItems(index).PopulateProrationFoodItemFI(col - firstFI + 1, If(row.IsNull(col), 0D, CDec(row(col))))
+                Next
+                Dim noMix As Boolean = table.Rows.Count > 1 AndAlso Not row.IsNull("CategoryID") AndAlso noMixIDs.Contains(CType(row("CategoryID"), Guid))
+                proration.ProrateSingleRow(Not noMix)
+                For col As Integer = firstFI To table.Columns.Count - 1
+                    Dim qty As Decimal = proration.FoodItems(index).FisForItem(col - firstFI)._qtyOut
+                    row(col) = If(qty > 0, CObj(qty), DBNull.Value)
+                Next
+            Next
+            Return result
+        End Function
+
         ''' <summary>The text of a breastfeeding level; the code itself when table 34 lacks it.</summary>
         Private Function BFLevelText(ByVal levelCd As String) As String
             If String.IsNullOrEmpty(levelCd) Then Return String.Empty
             Return If(_codeService.GetCodeDescription(BFLevelCodeTable, levelCd), levelCd)
+        End Function
+
+        ''' <summary>
+        ''' The profile of a package beginning on begin, as the screen determines it: the type in
+        ''' effect at the end of begin's period; for infants and children the age in months at the
+        ''' period's start (an infant of 12 months or more counts as a child); the breastfeeding
+        ''' level (not for children) and multiples (women only).
+        ''' </summary>
+        Private Function ProfileFor(ByVal participant As cParticipant, ByVal begin As Date, ByVal specialDiet As Boolean) As cPProfileReadOnly
+            Dim periodStart, periodEnd As Date
+            DetermineIssuanceDates(begin, periodStart, periodEnd)
+            Dim type As cParticipantType = If(participant.GetLatestParticipantType(periodEnd), participant.CurrentParticipantType)
+            If type Is Nothing Then Return Nothing
+            Dim typeCd As String = type.ParticipantTypeCD.Trim
+            Dim age As Byte? = Nothing
+            If (typeCd = "I" OrElse typeCd = "C") AndAlso participant.BirthDtDate.HasValue Then
+                Dim months As Integer = Math.Max(0, participant.CalculateAgeInMonths(participant.BirthDtDate.Value, periodStart))
+                If months <= Byte.MaxValue Then age = CByte(months)
+                If typeCd = "I" AndAlso months >= 12 Then typeCd = "C"
+            End If
+            Dim bfLevel As String = If(typeCd = "C", String.Empty, participant.GetBFLevel(If(type.RecordedDt.Date > periodStart, type.RecordedDt.Date, periodStart), periodStart, periodEnd))
+            Return _foodRuleService.GetParticipantProfile(typeCd, bfLevel, specialDiet, (typeCd = "B" OrElse typeCd = "P") AndAlso participant.Multiples(), age)
+        End Function
+
+        ''' <summary>
+        ''' A new package made by the system from begin, holding the profile's default model (its
+        ''' three tables copied, a food container per row) or, without one, empty.
+        ''' </summary>
+        Private Function NewSystemPackage(ByVal participant As cParticipant, ByVal profile As cPProfileReadOnly, ByVal begin As Date) As cParticipantRX
+            Dim rx As New cParticipantRX(participant.ID) With {.FoodRuleService = _foodRuleService, .PPro_ID = profile.ID, .EffectiveBegDt = New DateTimeOffset(begin),
+                                                               .InsertStfpID = SystemStaffID, .SRx_ID = Guid.NewGuid, .SRX2_ID = Guid.NewGuid, .SRx1_ID = Guid.NewGuid}
+            rx.EffectiveBegDtAsSaved = rx.EffectiveBegDt
+            Dim model As cModelForProfile = _foodRuleService.GetModelRxsForProfile(profile.ID, begin, False).FirstOrDefault(Function(m) m.DefaultModelIn)
+            If model Is Nothing Then
+                rx.CreateRXFoodPackageDataSets(Nothing)
+            Else
+                rx.Name = model.Name
+                rx.RxFoodPackage = model.FullRxDataset.Copy()
+                rx.TwoThirdRxFoodPackage = model.TwoThirdRxDataset.Copy()
+                rx.OneThirdRxFoodPackage = model.OneThirdRxDataset.Copy()
+                For Each row As DataRow In rx.RxFoodPackage.Tables(0).Rows
+                    rx.cParticipantRxProdContainerList.Add(New cParticipantRXProdContainer(rx.ID, CType(row("ItemID"), Guid)) With {.OddEvenCd = CStr(row("Month")), .ContainerDuplicationNr = CLng(row("ContainerDuplicationNr"))})
+                Next
+            End If
+            TryAssignBFLevelDescription(participant, rx)
+            Return rx
         End Function
 
 #End Region

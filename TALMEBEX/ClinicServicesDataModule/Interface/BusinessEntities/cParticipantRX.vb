@@ -279,9 +279,11 @@ Namespace TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities
 
         ''' <summary>
         ''' A copy with its own lists and containers/documents; the food DataSets are copied too.
+        ''' The copy is not in the store, so it counts as new.
         ''' </summary>
         Public Function CloneMe() As cParticipantRX
             Dim copy As cParticipantRX = CType(MemberwiseClone(), cParticipantRX)
+            copy._isNew = True
             copy.PropertyChangedEvent = Nothing
             copy.RxFoodPackage = RxFoodPackage?.Copy()
             copy.TwoThirdRxFoodPackage = TwoThirdRxFoodPackage?.Copy()
@@ -333,8 +335,61 @@ Namespace TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities
             OneThirdRxFoodPackage = full.Copy()
         End Sub
 
+        ''' <summary>
+        ''' Checks the package against its participant profile (PPro_ID) on startDate (the begin
+        ''' date when Nothing; endDate is not needed) and adds an Alert per finding, titled "Food
+        ''' Package Verification Results" with the package's ID, its message number and the
+        ''' message's parameters; True when there is none. 4800: the profile is unknown (nothing
+        ''' else is checked). 4834: the participant's age in months is outside the profile's ages.
+        ''' 4832: a food row's item is in no model package of the profile in effect. 4833: a row's
+        ''' total is above the largest total of its item in those models. Profile fallback: when
+        ''' profileFallbackNeeded, the package is special diet, every row is in category 21, 31 or
+        ''' 41 and AgeForProfileFallback is set, the models of the standard profile of the fallback
+        ''' age (its Item2) are allowed too.
+        ''' </summary>
         Public Function VerifyExistingFoodPackage(ByVal participant As cParticipant, ByVal alerts As ClientList(Of Alert), ByVal profileFallbackNeeded As Boolean, ByVal startDate As Date?, ByVal endDate As Date?) As Boolean
-            Throw New NotImplementedException("Verify a food package, show its alerts, and read EBT benefits from the card")
+            Dim count As Integer = alerts.Count
+            Dim asOf As Date = If(startDate, EffectiveBegDt.Date)
+            Dim profile As cPProfileReadOnly = If(PPro_ID.HasValue AndAlso FoodRuleService IsNot Nothing, FoodRuleService.GetParticipantProfile(PPro_ID.Value), Nothing)
+            If profile Is Nothing Then
+                AddAlert(alerts, 4800)
+                Return False
+            End If
+            If participant IsNot Nothing AndAlso participant.BirthDtDate.HasValue AndAlso (profile.MinAgeMoNr.HasValue OrElse profile.MaxAgeMoNr.HasValue) Then
+                Dim age As Integer = participant.CalculateAgeInMonths(participant.BirthDtDate.Value, asOf)
+                If age < If(profile.MinAgeMoNr, 0) OrElse age > If(profile.MaxAgeMoNr, Byte.MaxValue) Then AddAlert(alerts, 4834, age.ToString, profile.Name)
+            End If
+
+            Dim rows As List(Of DataRow) = If(RxFoodPackage Is Nothing, New List(Of DataRow), RxFoodPackage.Tables(0).Rows.Cast(Of DataRow)().Where(Function(r) r.RowState <> DataRowState.Deleted AndAlso Not r.IsNull("ItemID") AndAlso CType(r("ItemID"), Guid) <> Guid.Empty).ToList())
+            Dim profiles As New List(Of Guid) From {profile.ID}
+            Dim categoryNrs As Dictionary(Of Guid, Integer) = FoodRuleService.GetFoodCategories(False, False).ToDictionary(Function(c) c.ID, Function(c) c.CategoryNr)
+            If profileFallbackNeeded AndAlso SpecialDietIn AndAlso AgeForProfileFallback.Item1 >= 0 AndAlso AgeForProfileFallback.Item2 >= 0 AndAlso rows.Count > 0 AndAlso
+               rows.All(Function(r) Not r.IsNull("CategoryID") AndAlso categoryNrs.ContainsKey(CType(r("CategoryID"), Guid)) AndAlso {21, 31, 41}.Contains(categoryNrs(CType(r("CategoryID"), Guid)))) Then
+                Dim age As Integer = Math.Min(AgeForProfileFallback.Item2, Byte.MaxValue)
+                Dim fallback As cPProfileReadOnly = FoodRuleService.GetParticipantProfile(If(age < 12, "I", "C"), String.Empty, False, profile.MultiplesIn, CByte(age))
+                If fallback IsNot Nothing Then profiles.Add(fallback.ID)
+            End If
+
+            ' The largest total of each item over the allowed models.
+            Dim maximums As New Dictionary(Of Guid, Decimal)
+            For Each model As cModelForProfile In profiles.SelectMany(Function(id) FoodRuleService.GetModelRxsForProfile(id, asOf, False))
+                If model.FullRxDataset Is Nothing Then Continue For
+                For Each row As DataRow In model.FullRxDataset.Tables(0).Rows
+                    If row.RowState = DataRowState.Deleted OrElse row.IsNull("ItemID") Then Continue For
+                    Dim item As Guid = CType(row("ItemID"), Guid)
+                    maximums(item) = Math.Max(If(maximums.ContainsKey(item), maximums(item), 0D), RowTotal(row))
+                Next
+            Next
+            For Each row As DataRow In rows
+                Dim item As Guid = CType(row("ItemID"), Guid)
+                Dim name As String = If(row.IsNull("ItemDescription") OrElse CStr(row("ItemDescription")) = String.Empty, CStr(row("CategoryDescription")), CStr(row("ItemDescription")))
+                If Not maximums.ContainsKey(item) Then
+                    AddAlert(alerts, 4832, name, profile.Name)
+                ElseIf RowTotal(row) > maximums(item) Then
+                    AddAlert(alerts, 4833, name, RowTotal(row).ToString("0.##"), maximums(item).ToString("0.##"), profile.Name)
+                End If
+            Next
+            Return alerts.Count = count
         End Function
 
 #End Region
@@ -362,6 +417,14 @@ Namespace TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities
         Private Sub OnDeserialized(ByVal context As StreamingContext)
             MarkSaved()
         End Sub
+
+        Private Sub AddAlert(ByVal alerts As ClientList(Of Alert), ByVal number As Integer, ByVal ParamArray parameters As String())
+            alerts.Add(New Alert With {.Number = number.ToString, .Title = "Food Package Verification Results", .EntityId = ID, .Parameters = parameters})
+        End Sub
+
+        Private Shared Function RowTotal(ByVal row As DataRow) As Decimal
+            Return If(row.IsNull("Total"), 0D, CDec(row("Total")))
+        End Function
 
         ''' <summary>The live full-table rows whose category is a formula category.</summary>
         Private Function FormulaRows() As IEnumerable(Of DataRow)
