@@ -1,3 +1,6 @@
+Imports System.ComponentModel
+Imports System.Reflection
+
 Namespace TALMEBEX.Infrastructure.Control
 
     ''' <summary>
@@ -11,6 +14,11 @@ Namespace TALMEBEX.Infrastructure.Control
 #Region " Properties "
 
         Private _rowValid As Boolean = True
+        Private WithEvents _source As BindingSource
+        ''' <summary>
+        ''' The row last entered, -1 after rows were removed.
+        ''' </summary>
+        Private _rowEntered As Integer = -1
 
         Public Property RowEditing As Integer = -1
 
@@ -71,9 +79,42 @@ Namespace TALMEBEX.Infrastructure.Control
 
 #Region " Overrides "
 
+        ''' <summary>
+        ''' The bound item of the row is put in edit (IEditableObject) as .NET's grid does, so
+        ''' the values written while the cell is edited stay proposed until the edit ends.
+        ''' </summary>
         Protected Overrides Sub OnCellBeginEdit(ByVal e As DataGridViewCellCancelEventArgs)
             MyBase.OnCellBeginEdit(e)
-            If Not e.Cancel Then RowEditing = e.RowIndex
+            If e.Cancel Then Return
+            RowEditing = e.RowIndex
+            Dim item As IEditableObject = TryCast(Rows(e.RowIndex).DataBoundItem, IEditableObject)
+            If item IsNot Nothing Then item.BeginEdit()
+        End Sub
+
+        ''' <summary>
+        ''' The edited value is committed (so computed columns such as a total follow) before the
+        ''' screen handles the end of the edit; what the screen then writes to the row is
+        ''' committed after it. The list does not announce these commits (Mono's BindingSource
+        ''' would pass them on to the handlers that are still writing the row).
+        ''' </summary>
+        Protected Overrides Sub OnCellEndEdit(ByVal e As DataGridViewCellEventArgs)
+            Dim item As IEditableObject = If(e.RowIndex >= 0 AndAlso e.RowIndex < Rows.Count, TryCast(Rows(e.RowIndex).DataBoundItem, IEditableObject), Nothing)
+            CommitSilently(item)
+            If item IsNot Nothing Then item.BeginEdit()
+            MyBase.OnCellEndEdit(e)
+            CommitSilently(item)
+            If e.RowIndex >= 0 AndAlso e.RowIndex < Rows.Count Then InvalidateRow(e.RowIndex)
+        End Sub
+
+        Private Sub CommitSilently(ByVal item As IEditableObject)
+            If item Is Nothing Then Return
+            Dim source As BindingSource = TryCast(DataSource, BindingSource)
+            If source IsNot Nothing Then source.RaiseListChangedEvents = False
+            Try
+                item.EndEdit()
+            Finally
+                If source IsNot Nothing Then source.RaiseListChangedEvents = True
+            End Try
         End Sub
 
         ''' <summary>
@@ -95,10 +136,84 @@ Namespace TALMEBEX.Infrastructure.Control
             MyBase.OnCellFormatting(e)
         End Sub
 
+        ''' <summary>
+        ''' Text box and combo box columns get the cells below, which parse edited values as
+        ''' .NET's cells do (Mono's convert the shown text itself to the value's type).
+        ''' </summary>
+        Protected Overrides Sub OnColumnAdded(ByVal e As DataGridViewColumnEventArgs)
+            Dim template As DataGridViewCell = e.Column.CellTemplate
+            Dim cell As DataGridViewCell = Nothing
+            If template IsNot Nothing AndAlso template.GetType() Is GetType(DataGridViewComboBoxCell) Then cell = New ComboBoxValueCell
+            If template IsNot Nothing AndAlso template.GetType() Is GetType(DataGridViewTextBoxCell) Then cell = New TextBoxValueCell
+            If cell IsNot Nothing Then
+                For Each prop As PropertyInfo In template.GetType().GetProperties(BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.DeclaredOnly)
+                    If prop.CanWrite AndAlso prop.GetIndexParameters().Length = 0 Then prop.SetValue(cell, prop.GetValue(template, Nothing), Nothing)
+                Next
+                e.Column.CellTemplate = cell
+            End If
+            MyBase.OnColumnAdded(e)
+        End Sub
+
+        ''' <summary>
+        ''' RowEnter is raised only when another row is entered (Mono's grid raises it again for
+        ''' each cell of the same row).
+        ''' </summary>
+        Protected Overrides Sub OnRowEnter(ByVal e As DataGridViewCellEventArgs)
+            If e.RowIndex = _rowEntered Then Return
+            _rowEntered = e.RowIndex
+            MyBase.OnRowEnter(e)
+        End Sub
+
+        Protected Overrides Sub OnRowsRemoved(ByVal e As DataGridViewRowsRemovedEventArgs)
+            _rowEntered = -1
+            MyBase.OnRowsRemoved(e)
+        End Sub
+
         Protected Overrides Sub OnDataSourceChanged(ByVal e As EventArgs)
             RowEditing = -1
+            _source = TryCast(DataSource, BindingSource)
             MyBase.OnDataSourceChanged(e)
         End Sub
+
+        ''' <summary>
+        ''' A new list in the grid's BindingSource (e.g. with an added quantity column) binds the
+        ''' columns to its fields again (Mono's grid binds them only when its own DataSource or
+        ''' BindingContext changes).
+        ''' </summary>
+        Private Sub _source_DataSourceChanged(ByVal sender As Object, ByVal e As EventArgs) Handles _source.DataSourceChanged, _source.DataMemberChanged
+            MyBase.OnBindingContextChanged(EventArgs.Empty)
+        End Sub
+
+#End Region
+
+#Region " Cells "
+
+        ''' <summary>
+        ''' An empty text stores the style's DataSourceNullValue (DBNull for a DataTable).
+        ''' </summary>
+        Private Class TextBoxValueCell
+            Inherits DataGridViewTextBoxCell
+
+            Public Overrides Function ParseFormattedValue(ByVal formattedValue As Object, ByVal cellStyle As DataGridViewCellStyle, ByVal formattedValueTypeConverter As TypeConverter, ByVal valueTypeConverter As TypeConverter) As Object
+                If String.IsNullOrEmpty(TryCast(formattedValue, String)) AndAlso String.IsNullOrEmpty(TryCast(cellStyle.NullValue, String)) Then Return cellStyle.DataSourceNullValue
+                Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
+            End Function
+        End Class
+
+        ''' <summary>
+        ''' The ValueMember of the item chosen in the editor is stored.
+        ''' </summary>
+        Private Class ComboBoxValueCell
+            Inherits DataGridViewComboBoxCell
+
+            Public Overrides Function ParseFormattedValue(ByVal formattedValue As Object, ByVal cellStyle As DataGridViewCellStyle, ByVal formattedValueTypeConverter As TypeConverter, ByVal valueTypeConverter As TypeConverter) As Object
+                Dim editor As ComboBox = TryCast(DataGridView?.EditingControl, ComboBox)
+                If IsInEditMode AndAlso editor IsNot Nothing AndAlso editor.SelectedItem IsNot Nothing AndAlso Not String.IsNullOrEmpty(ValueMember) Then
+                    Return CallByName(editor.SelectedItem, ValueMember, CallType.Get)
+                End If
+                Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
+            End Function
+        End Class
 
 #End Region
 
