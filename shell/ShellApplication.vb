@@ -48,11 +48,14 @@ Public Module ShellApplication
             .Add(Of IProfileFallbackService)(New ProfileFallbackController.ProfileFallbackService(dataFolder))
             .Add(Of IEntityTranslatorService)(New EntityTranslatorService())
             .Add(Of ILoginService)(New LoginController.LoginService(dataFolder))
+            .Add(Of HIEController.Interface.Services.IHIEService)(New HIEController.HIEService(dataFolder))
         End With
         root.Workspaces.Add(form.MainWorkspace, WorkspaceNames.MainWorkspace)
         root.Workspaces.Add(New TALMEBEX.Infrastructure.Library.UI.WindowWorkspace(form), WorkspaceNames.ModalWindows)
         root.Items.Add(form, "Shell")
+        root.Items.Add(New CardReaderController.CardReaderService(dataFolder), "CardReader")
         form.RootWorkItem = root
+        root.Items.AddNew(Of CSViewModule.HIEDataPicker)()
         root.Items.AddNew(Of ModuleInitializer)().Load()
         Return root
     End Function

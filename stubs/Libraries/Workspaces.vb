@@ -171,7 +171,8 @@ Namespace Microsoft.Practices.CompositeUI.WinForms
                 If TypeOf control Is Form Then CType(control, Form).FormBorderStyle = FormBorderStyle.None
                 control.Dock = DockStyle.Fill
                 window.Controls.Add(control)
-                control.Visible = True
+                ' Shown once the window exists, so a hosted Form loads before it is shown (Mono).
+                AddHandler window.Load, Sub(sender, e) control.Visible = True
             End If
             If smartPartInfo IsNot Nothing Then window.Text = smartPartInfo.Title
             AddHandler window.FormClosing, Sub(sender, e) OnWindowClosing(smartPart, e)

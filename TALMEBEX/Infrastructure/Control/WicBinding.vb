@@ -6,8 +6,10 @@ Namespace TALMEBEX.Infrastructure.Control
     ''' <summary>
     ''' A Binding that shows a missing value (Nothing or DBNull) as an empty text, and writes an
     ''' empty control value back as Nothing (not DBNull), also for a nullable data property. When
-    ''' it changes the current item of a BindingSource, the source announces that item as changed
-    ''' (as .NET's BindingSource does for its current item; Mono's does not).
+    ''' it changes the current item of a BindingSource, the source announces that item as changed.
+    ''' An item changed at the source's current position is read again into the control and raises
+    ''' the source's CurrentItemChanged, as .NET's CurrencyManager does (Mono's does neither, e.g.
+    ''' after ResetCurrentItem).
     ''' </summary>
     Public Class WicBinding
         Inherits Binding
@@ -19,12 +21,14 @@ Namespace TALMEBEX.Infrastructure.Control
 
         Public Sub New(ByVal propertyName As String, ByVal dataSource As Object, ByVal dataMember As String, ByVal formattingEnabled As Boolean)
             MyBase.New(propertyName, dataSource, dataMember, formattingEnabled)
+            Follow(TryCast(dataSource, BindingSource))
             Me.FormattingEnabled = formattingEnabled
             DataSourceNullValue = Nothing
         End Sub
 
         Public Sub New(ByVal propertyName As String, ByVal dataSource As Object, ByVal dataMember As String, ByVal formattingEnabled As Boolean, ByVal updateMode As DataSourceUpdateMode)
             MyBase.New(propertyName, dataSource, dataMember, formattingEnabled, updateMode)
+            Follow(TryCast(dataSource, BindingSource))
             Me.FormattingEnabled = formattingEnabled
             DataSourceNullValue = Nothing
         End Sub
@@ -56,21 +60,27 @@ Namespace TALMEBEX.Infrastructure.Control
             If source IsNot Nothing AndAlso e.BindingCompleteContext = BindingCompleteContext.DataSourceUpdate AndAlso
                e.BindingCompleteState = BindingCompleteState.Success AndAlso Not Object.Equals(_valueBefore, MemberValue()) Then
                 _valueBefore = MemberValue()
-                AnnounceCurrentItemChanged(source)
+                source.ResetCurrentItem()
             End If
         End Sub
 
+        Private Sub Follow(ByVal source As BindingSource)
+            If source IsNot Nothing Then AddHandler source.ListChanged, AddressOf SourceListChanged
+        End Sub
+
         ''' <summary>
-        ''' Raises the source's ItemChanged for its current item and CurrentItemChanged (Mono's
-        ''' CurrencyManager raises the latter only while an IEditableObject item is in edit).
+        ''' The last change already announced as CurrentItemChanged: every binding of a source gets
+        ''' the same arguments, and only the first raises it.
         ''' </summary>
-        Private Shared Sub AnnounceCurrentItemChanged(ByVal source As BindingSource)
-            Dim raised As Boolean = False
-            Dim handler As EventHandler = Sub(sender, e) raised = True
-            AddHandler source.CurrentItemChanged, handler
-            source.ResetCurrentItem()
-            RemoveHandler source.CurrentItemChanged, handler
-            If Not raised Then GetType(BindingSource).GetMethod("OnCurrentItemChanged", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(source, {EventArgs.Empty})
+        Private Shared _announced As ListChangedEventArgs
+
+        Private Sub SourceListChanged(ByVal sender As Object, ByVal e As ListChangedEventArgs)
+            If e.ListChangedType <> ListChangedType.ItemChanged OrElse e.NewIndex <> CType(sender, BindingSource).Position Then Return
+            If IsBinding Then ReadValue()
+            If e IsNot _announced Then
+                _announced = e
+                GetType(BindingSource).GetMethod("OnCurrentItemChanged", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(sender, {EventArgs.Empty})
+            End If
         End Sub
 
         Private Function MemberValue() As Object

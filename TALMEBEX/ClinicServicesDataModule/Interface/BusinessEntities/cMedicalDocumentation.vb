@@ -1,6 +1,9 @@
 Imports System.ComponentModel
 Imports System.Runtime.CompilerServices
+Imports Microsoft.Practices.EnterpriseLibrary.Validation
+Imports Microsoft.Practices.EnterpriseLibrary.Validation.Validators
 Imports Newtonsoft.Json
+Imports TALMEBEX.Infrastructure.Interface
 
 Namespace TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities
 
@@ -8,6 +11,7 @@ Namespace TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities
     ''' A documentation record of a food package: a medical prescription or a religious need,
     ''' numbered on the package by its Doc ID (DocumentationIDNr).
     ''' </summary>
+    <HasSelfValidation()> _
     Public Class cMedicalDocumentation
         Implements INotifyPropertyChanged
 
@@ -125,6 +129,28 @@ Namespace TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities
             result._isNew = True
             Return result
         End Function
+
+#End Region
+
+#Region " Validation "
+
+        ''' <summary>
+        ''' Required fields (9001, in screen order): medical documentation needs the Rx expiration
+        ''' date, diagnosis and prescribing authority, a religious reason its details; both need
+        ''' the Doc ID.
+        ''' </summary>
+        <SelfValidation()> _
+        Private Sub ValidateRequired(ByVal results As ValidationResults)
+            Dim require = Sub(missing As Boolean, name As String)
+                              If missing Then results.AddResult(New WICValidationResult(New List(Of String) From {name}, "9001", Me, name))
+                          End Sub
+            Dim medical As Boolean = MedicalDocumentationIn
+            require(medical AndAlso Not SpclForRenewDt.HasValue, "Rx Expiration Date")
+            require(medical AndAlso String.IsNullOrWhiteSpace(MedicalDiagCd), "Medical Diagnosis")
+            require(ReligiousNeedIn AndAlso String.IsNullOrWhiteSpace(MedicalDetail), "Additional Details")
+            require(medical AndAlso String.IsNullOrWhiteSpace(PrescribingAuthNm), "Prescribing Authority")
+            require(DocumentationIDNr = 0, "Doc ID")
+        End Sub
 
 #End Region
 
