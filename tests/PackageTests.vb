@@ -136,6 +136,7 @@ Public Class PackageTests
             Assert.Equal("Fully Breastfeeding Standard", rx.Name)
             Assert.Equal(Rows(rx.RxFoodPackage).Select(Function(r) CType(r("ItemID"), Guid)), rx.cParticipantRxProdContainerList.Select(Function(c) c.PCon_ID))
             Assert.True(Nav(view).CurrentlyAdding)
+            Assert.False(ShellHarness.Find(Of DataGridView)(view, "grdFoodPackage").ReadOnly)
             Assert.Empty(shell.MessageBoxes)
         End Using
     End Sub

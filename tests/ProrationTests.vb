@@ -1,12 +1,20 @@
+Imports System.IO
+Imports System.Reflection
+Imports Newtonsoft.Json
+Imports Newtonsoft.Json.Linq
 Imports Xunit
+Imports TALMEBEX.Food.FoodPackage
+Imports TALMEBEX.Infrastructure.Control
+Imports TALMEBEX.Infrastructure.Interface.Constants
 Imports TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities
 Imports TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities.Custom
 Imports TALMEBEX.ClinicServicesDataModule.Interface.Services
 Imports TALMEBEX.FoodRuleController.Interface.Services
 
 ''' <summary>
-''' The 2/3 and 1/3 proration rule on single rows over the sample food rules, and the whole-package
-''' proration and parse of the data module.
+''' The 2/3 and 1/3 proration rule on single rows over the sample food rules, the whole-package
+''' proration and parse of the data module, and the Full, 2/3 and 1/3 views on the screen with
+''' their Validate rules.
 ''' </summary>
 Public Class ProrationTests
 
@@ -115,7 +123,219 @@ Public Class ProrationTests
 
 #End Region
 
+#Region " Screen "
+
+    <Fact>
+    Public Sub TwoThirdAndOneThirdShowTheProratedTablesForQuantityEditsOnlyAndFullReturns()
+        ' The views show without the FI.ProrateAllowed parameter too.
+        Using shell As ShellHarness = Start(Nothing, """FI.ProrateAllowed""", """FI.Other""")
+            Dim view As FoodPackageView = Edit(shell)
+            Dim rx As cParticipantRX = Current(view)
+            Dim cells As WICDataGridView = Grid(view)
+            Assert.True(Ctl(Of RadioButton)(view, "rdoTwoThirds").Visible AndAlso Ctl(Of RadioButton)(view, "rdoOneThird").Visible)
+            Show(view, "rdoTwoThirds")
+            Assert.Same(rx.TwoThirdRxFoodPackage, Source(view))
+            Assert.Equal("2", cells.Rows(1).Cells("F2").FormattedValue)
+            Assert.False(Enabled(view, "btnAddFood") OrElse Enabled(view, "btnRemoveFood") OrElse Enabled(view, "chkSelfReported") OrElse Enabled(view, "chkSpecialDiet"))
+            Assert.True(Ctl(Of TextBox)(view, "txtDetails").ReadOnly)
+            For Each locked As Object() In {New Object() {"colItem", 1}, New Object() {"colMonth", 1}, New Object() {"F1", 0}}
+                ClickCell(cells, CStr(locked(0)), CInt(locked(1)))
+                Assert.False(cells.BeginEdit(True))
+            Next
+            Enter(cells, "F2", 1, "1")
+            Assert.Equal({1D, 3D}, {Qty(rx.TwoThirdRxFoodPackage, 1, "F2"), Qty(rx.RxFoodPackage, 1, "F2")})
+            Show(view, "rdoOneThird")
+            Assert.Same(rx.OneThirdRxFoodPackage, Source(view))
+            Assert.Equal("1", cells.Rows(1).Cells("F2").FormattedValue)
+            Show(view, "rdoFull")
+            Assert.Same(rx.RxFoodPackage, Source(view))
+            Assert.True(Enabled(view, "btnAddFood") AndAlso Enabled(view, "chkSelfReported"))
+            ' The 2/3 edit is saved as made.
+            shell.Answering(DialogResult.OK, Sub() shell.Form.Fire(CommandNames.Save))
+            Assert.Equal(1D, CDec(JObject.Parse(File.ReadAllText(Path.Combine(shell.DataFolder, "Family.json")))("AllParticipants")(0)("cParticipantRXList")(1)("TwoThirdRxFoodPackage")("Rows")(1)("F2")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AddedRowsAreProratedOneByOneAndChangedColumnsWholeOnSave()
+        Using shell As ShellHarness = Start(Nothing)
+            Dim view As FoodPackageView = Edit(shell)
+            Dim rx As cParticipantRX = Current(view)
+            Dim cells As WICDataGridView = Grid(view)
+            Show(view, "rdoTwoThirds")
+            Enter(cells, "F2", 1, "1")
+            Show(view, "rdoFull")
+            Dim row As Integer = AddFood(view, 1, 1, "ALL")
+            Enter(cells, "F2", row, "3")
+            Show(view, "rdoTwoThirds")
+            Assert.Equal({1D, 2D}, {Qty(rx.TwoThirdRxFoodPackage, 1, "F2"), Qty(rx.TwoThirdRxFoodPackage, row, "F2")})
+            Show(view, "rdoOneThird")
+            Assert.Equal(1D, Qty(rx.OneThirdRxFoodPackage, row, "F2"))
+            ' A new FI column: on save the whole package is prorated again.
+            Show(view, "rdoFull")
+            Click(view, "btnAddFI")
+            Enter(cells, "F4", 5, "3")
+            shell.Answering(DialogResult.OK, Sub() shell.Form.Fire(CommandNames.Save))
+            Assert.Equal({2D, 2D, 2D}, {Qty(rx.TwoThirdRxFoodPackage, 1, "F2"), Qty(rx.TwoThirdRxFoodPackage, row, "F2"), Qty(rx.TwoThirdRxFoodPackage, 5, "F4")})
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub APackageCreatedOnTheScreenIsProratedWhole()
+        Using shell As New ShellHarness()
+            Dim view As FoodPackageView = Edit(shell, "btnAdd")
+            Dim rx As cParticipantRX = Current(view)
+            Dim selector As ComboBox = Ctl(Of ComboBox)(view, "cboModelFoodPackageSelector")
+            selector.SelectedItem = selector.Items.Cast(Of Object)().First(Function(m) String.IsNullOrEmpty(m.Name))   ' no model
+            Enter(Grid(view), "F1", AddFood(view, 3, 4, "ALL"), "3")
+            Dim before As DataSet = rx.TwoThirdRxFoodPackage
+            Show(view, "rdoTwoThirds")
+            Assert.NotSame(before, rx.TwoThirdRxFoodPackage)
+            Assert.Equal({2D, 1D}, {Qty(rx.TwoThirdRxFoodPackage, 0, "F1"), Qty(rx.OneThirdRxFoodPackage, 0, "F1")})
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ProrateAllowedNoHidesTheViewsAndSaveRegeneratesAProratedTableWithAnEmptyFI()
+        Using shell As ShellHarness = Start(Sub(data) Strip(data, "TwoThirdRxFoodPackage", "F3"), """FI.ProrateAllowed"", ""CharacterValue"": ""YES""", """FI.ProrateAllowed"", ""CharacterValue"": ""NO""")
+            Dim view As FoodPackageView = Edit(shell)
+            Dim rx As cParticipantRX = Current(view)
+            Assert.True(Ctl(Of RadioButton)(view, "rdoFull").Visible)
+            Assert.False(Ctl(Of RadioButton)(view, "rdoTwoThirds").Visible OrElse Ctl(Of RadioButton)(view, "rdoOneThird").Visible)
+            shell.Answering(DialogResult.OK, Sub() shell.Form.Fire(CommandNames.Save))
+            Assert.Equal({2D, 1D}, {Qty(rx.TwoThirdRxFoodPackage, 1, "F3"), Qty(rx.TwoThirdRxFoodPackage, 5, "F3")})
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ProratedTablesRaise10405And4831InTheOtherViews()
+        Using shell As ShellHarness = Start(Sub(data)
+                                                For Each size As String In {"TwoThirdRxFoodPackage", "OneThirdRxFoodPackage"}
+                                                    Strip(data, size, "F3")
+                                                    Rx(data)(size)("Rows")(2)("F1") = 1   ' cheese beside the CVV
+                                                Next
+                                            End Sub)
+            Dim view As FoodPackageView = Edit(shell)
+            Dim unvalidated As String = "Updates to the {0} package have not been validated. Cancel the screen and complete an update for {0} and perform all edits or forward to your supervisor who can complete the edit."
+            Dim twoThird As String() = {String.Format(unvalidated, "2/3"), "In the 2/3 view, FI3: no quantity has been entered."}
+            Dim oneThird As String() = {String.Format(unvalidated, "1/3"), "In the 1/3 view, FI3: no quantity has been entered."}
+            Assert.Equal(twoThird.Concat(oneThird), Messages(shell))
+            ' The shown view is checked by the package rules instead.
+            Show(view, "rdoTwoThirds")
+            Assert.Empty(twoThird.Intersect(Messages(shell)))
+            Assert.Equal(oneThird, oneThird.Intersect(Messages(shell)))
+        End Using
+    End Sub
+
+#End Region
+
 #Region " Helpers "
+
+    ''' <summary>Maria's current package in the family data.</summary>
+    Private Shared Function Rx(ByVal data As JObject) As JToken
+        Return data("AllParticipants")(0)("cParticipantRXList")(1)
+    End Function
+
+    Private Shared Sub Strip(ByVal data As JObject, ByVal size As String, ByVal fi As String)
+        For Each row As JObject In Rx(data)(size)("Rows")
+            row.Remove(fi)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' A shell on a data copy where Maria's current package begins today (so it can be edited),
+    ''' changed by change; parameters: pairs of texts replaced in SystemParameters.json.
+    ''' </summary>
+    Private Shared Function Start(ByVal change As Action(Of JObject), ParamArray ByVal parameters() As String) As ShellHarness
+        Return New ShellHarness(Sub(folder)
+                                    Dim file As String = Path.Combine(folder, "Family.json")
+                                    Dim data As JObject = JObject.Load(New JsonTextReader(New StringReader(IO.File.ReadAllText(file))) With {.DateParseHandling = DateParseHandling.None})
+                                    Rx(data)("EffectiveBegDt") = Date.Today.ToString("s")
+                                    If change IsNot Nothing Then change(data)
+                                    IO.File.WriteAllText(file, data.ToString())
+                                    For i As Integer = 0 To parameters.Length - 1 Step 2
+                                        StartTests.ReplaceInFile(folder, "SystemParameters.json", parameters(i), parameters(i + 1))
+                                    Next
+                                End Sub)
+    End Function
+
+    ''' <summary>Opens the screen on Maria's current package and clicks the navigator's Edit (or button).</summary>
+    Private Shared Function Edit(ByVal shell As ShellHarness, Optional ByVal button As String = "btnEdit") As FoodPackageView
+        Dim view As FoodPackageView = shell.Open(EventTopicNames.PaperOnlyFoodPackage)
+        Dim navigator As NavigatorUserControl = Ctl(Of NavigatorUserControl)(view, "baseNavigatorUserControl")
+        navigator.OnMoveNextItemClick()
+        shell.Answering(DialogResult.Yes, Sub() Ctl(Of Button)(navigator, button).PerformClick())
+        Application.DoEvents()
+        Return view
+    End Function
+
+    Private Shared Function Current(ByVal view As FoodPackageView) As cParticipantRX
+        Return CType(ShellHarness.Member(view, "CurrentParticipantRX"), cParticipantRX)
+    End Function
+
+    Private Shared Function Ctl(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
+        Return ShellHarness.Find(Of T)(parent, name)
+    End Function
+
+    Private Shared Function Grid(ByVal view As FoodPackageView) As WICDataGridView
+        Return Ctl(Of WICDataGridView)(view, "grdFoodPackage")
+    End Function
+
+    Private Shared Function Source(ByVal view As FoodPackageView) As Object
+        Return CType(ShellHarness.Member(view, "bsContent"), BindingSource).DataSource
+    End Function
+
+    Private Shared Function Qty(ByVal ds As DataSet, ByVal row As Integer, ByVal fi As String) As Decimal
+        Return CDec(ds.Tables(0).Rows(row)(fi))
+    End Function
+
+    Private Shared Function Enabled(ByVal view As Control, ByVal name As String) As Boolean
+        Return Ctl(Of Control)(view, name).Enabled
+    End Function
+
+    ''' <summary>Clicks a view's radio button (Full, 2/3 or 1/3).</summary>
+    Private Shared Sub Show(ByVal view As FoodPackageView, ByVal name As String)
+        Ctl(Of RadioButton)(view, name).Checked = True
+        Application.DoEvents()
+    End Sub
+
+    Private Shared Sub Click(ByVal view As Control, ByVal name As String)
+        Ctl(Of Button)(view, name).PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    Private Shared Function Messages(ByVal shell As ShellHarness) As String()
+        Return shell.Form.Messages.Items.Cast(Of String)().ToArray()
+    End Function
+
+    ''' <summary>A mouse click on the cell, as the grid reports it.</summary>
+    Private Shared Sub ClickCell(ByVal grid As DataGridView, ByVal column As String, ByVal row As Integer)
+        grid.CurrentCell = grid.Rows(row).Cells(column)
+        GetType(DataGridView).GetMethod("OnCellMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellMouseEventArgs(grid.Columns(column).Index, row, 1, 1, New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0))})
+    End Sub
+
+    ''' <summary>Clicks the cell, edits it (combo value or text) and ends the edit.</summary>
+    Private Shared Sub Enter(ByVal grid As DataGridView, ByVal column As String, ByVal row As Integer, ByVal value As Object)
+        ClickCell(grid, column, row)
+        If Not grid.IsCurrentCellInEditMode Then Assert.True(grid.BeginEdit(True))
+        If TypeOf grid.EditingControl Is ComboBox Then
+            CType(grid.EditingControl, ComboBox).SelectedValue = value
+        Else
+            grid.EditingControl.Text = CStr(value)
+        End If
+        Assert.True(grid.EndEdit())
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>Adds a food row on the full view and fills category, item and month by number.</summary>
+    Private Shared Function AddFood(ByVal view As FoodPackageView, ByVal category As Integer, ByVal container As Integer, ByVal month As String) As Integer
+        Click(view, "btnAddFood")
+        Dim row As Integer = Grid(view).CurrentCell.RowIndex
+        Enter(Grid(view), "colCategory", row, New Guid("10000000-0000-0000-0000-" & category.ToString("000000000000")))
+        Enter(Grid(view), "colItem", row, New Guid("30000000-0000-0000-0000-" & container.ToString("000000000000")))
+        Enter(Grid(view), "colMonth", row, month)
+        Return row
+    End Function
 
     ''' <summary>Prorates one row as the presenter does and returns the FI outputs (checking TotalQtyOut).</summary>
     Private Shared Function Prorate(ByVal rules As IFoodRuleService, ByVal level As Byte, ByVal itemID As Guid, ByVal qtys As Decimal(),

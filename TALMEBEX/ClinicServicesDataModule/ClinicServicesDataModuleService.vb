@@ -228,8 +228,11 @@ Namespace TALMEBEX.ClinicServicesDataModule
         End Sub
 
         ''' <summary>
-        ''' Prorates the full package rxDataset into new 2/3 and 1/3 tables of rx: copies of it (the
-        ''' same rows in the same order, deleted ones included, Total by its expression) whose FI
+        ''' When prorateOnly or when rx's columns changed (isRxSchemaChanged; CheckProratedPackages sets
+        ''' it for a missing or broken prorated table), prorates the full package rxDataset into new
+        ''' 2/3 and 1/3 tables of rx; otherwise the stored prorated tables, edited in their views, are
+        ''' kept. The new tables are copies of rxDataset (the same rows in the same order, deleted ones
+        ''' included, Total by its expression) whose FI
         ''' quantities come from FoodBenefitsProration; as in the presenter, formula and medical-food
         ''' rows are prorated without mixing (mixCheck False) when the package has more than one row
         ''' and Food.FormulaMixedFIs is not yes. Unless prorateOnly, the full table is then parsed
@@ -244,8 +247,10 @@ Namespace TALMEBEX.ClinicServicesDataModule
             If mixedParam Is Nothing OrElse If(mixedParam.CharacterValue, String.Empty).Trim.ToLower <> "yes" Then
                 noMixIDs = _foodRuleService.GetFoodCategories(False, False).Where(Function(c) c.FormulaIn OrElse c.MedicalFoodIn.GetValueOrDefault()).Select(Function(c) c.ID).ToList()
             End If
-            rx.TwoThirdRxFoodPackage = ProratedPackage(rxDataset, 2, noMixIDs)
-            rx.OneThirdRxFoodPackage = ProratedPackage(rxDataset, 1, noMixIDs)
+            If prorateOnly OrElse rx.isRxSchemaChanged Then
+                rx.TwoThirdRxFoodPackage = ProratedPackage(rxDataset, 2, noMixIDs)
+                rx.OneThirdRxFoodPackage = ProratedPackage(rxDataset, 1, noMixIDs)
+            End If
             If prorateOnly Then Return
 
             If Not String.IsNullOrEmpty(modelName) Then rx.Name = modelName

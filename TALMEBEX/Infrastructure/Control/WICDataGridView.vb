@@ -53,6 +53,23 @@ Namespace TALMEBEX.Infrastructure.Control
             Return CType(CurrentRow.DataBoundItem, T)
         End Function
 
+        Private _screenReadOnly As Boolean
+        Private _noEditRights As Boolean
+
+        ''' <summary>
+        ''' The read-only state the screen chooses; the grid stays read-only while the edit right
+        ''' given to SetSecurity is missing too.
+        ''' </summary>
+        Public Shadows Property [ReadOnly]() As Boolean
+            Get
+                Return MyBase.ReadOnly
+            End Get
+            Set(ByVal value As Boolean)
+                _screenReadOnly = value
+                MyBase.ReadOnly = _screenReadOnly OrElse _noEditRights
+            End Set
+        End Property
+
         ''' <summary>
         ''' Users never add or delete rows in the grid itself. Without edit rights the grid
         ''' becomes read-only; with them it keeps the read-only state the screen chose.
@@ -60,7 +77,8 @@ Namespace TALMEBEX.Infrastructure.Control
         Public Sub SetSecurity(ByVal canAdd As Boolean, ByVal canEdit As Boolean, ByVal canDelete As Boolean)
             AllowUserToAddRows = False
             AllowUserToDeleteRows = False
-            If Not canEdit Then [ReadOnly] = True
+            _noEditRights = Not canEdit
+            MyBase.ReadOnly = _screenReadOnly OrElse _noEditRights
             If AddRowButton IsNot Nothing Then AddRowButton.Enabled = canAdd
             If RemoveRowButton IsNot Nothing Then RemoveRowButton.Enabled = canDelete
         End Sub
