@@ -62,53 +62,6 @@ Public Class FoodRowTests
         Return view
     End Function
 
-    Private Shared Function Current(view As FoodPackageView) As cParticipantRX
-        Return CType(ShellHarness.Member(view, "CurrentParticipantRX"), cParticipantRX)
-    End Function
-
-    Private Shared Function Ctl(Of T As Control)(parent As Control, name As String) As T
-        Return ShellHarness.Find(Of T)(parent, name)
-    End Function
-
-    Private Shared Function Grid(view As FoodPackageView) As WICDataGridView
-        Return Ctl(Of WICDataGridView)(view, "grdFoodPackage")
-    End Function
-
-    Private Shared Function Enabled(view As Control, name As String) As Boolean
-        Return Ctl(Of Control)(view, name).Enabled
-    End Function
-
-    Private Shared Sub Click(view As Control, name As String)
-        Ctl(Of Button)(view, name).PerformClick()
-        Application.DoEvents()
-    End Sub
-
-    Private Shared Function Messages(shell As ShellHarness) As String()
-        Return shell.Form.Messages.Items.Cast(Of String)().ToArray()
-    End Function
-
-    ''' <summary>A mouse click on the cell, as the grid reports it.</summary>
-    Private Shared Sub ClickCell(grid As DataGridView, column As String, row As Integer)
-        grid.CurrentCell = grid.Rows(row).Cells(column)
-        GetType(DataGridView).GetMethod("OnCellMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellMouseEventArgs(grid.Columns(column).Index, row, 1, 1, New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0))})
-    End Sub
-
-    ''' <summary>Clicks the cell, edits it (combo value, text, check box) and ends the edit.</summary>
-    Private Shared Sub Enter(grid As DataGridView, column As String, row As Integer, value As Object)
-        ClickCell(grid, column, row)
-        If Not grid.IsCurrentCellInEditMode Then Assert.True(grid.BeginEdit(True))
-        If TypeOf grid.EditingControl Is ComboBox Then
-            CType(grid.EditingControl, ComboBox).SelectedValue = value
-        ElseIf grid.EditingControl IsNot Nothing Then
-            grid.EditingControl.Text = CStr(value)
-        Else
-            CType(grid.CurrentCell, IDataGridViewEditingCell).EditingCellFormattedValue = value
-            grid.NotifyCurrentCellDirty(True)
-        End If
-        Assert.True(grid.EndEdit())
-        Application.DoEvents()
-    End Sub
-
     ''' <summary>Types keys into the cell's editor as the keyboard does; returns its text.</summary>
     Private Shared Function Typed(grid As DataGridView, column As String, row As Integer, keys As String) As String
         ClickCell(grid, column, row)
@@ -121,16 +74,6 @@ Public Class FoodRowTests
             If Not e.Handled Then box.AppendText(key)
         Next
         Return box.Text
-    End Function
-
-    ''' <summary>Adds a food row and fills category, item and month.</summary>
-    Private Shared Function AddFood(view As FoodPackageView, category As Integer, container As Integer, month As String) As Integer
-        Click(view, "btnAddFood")
-        Dim row As Integer = Grid(view).CurrentCell.RowIndex
-        Enter(Grid(view), "colCategory", row, Cat(category))
-        Enter(Grid(view), "colItem", row, Item(container))
-        Enter(Grid(view), "colMonth", row, month)
-        Return row
     End Function
 
 #End Region

@@ -269,18 +269,6 @@ Public Class ProrationTests
         Return view
     End Function
 
-    Private Shared Function Current(ByVal view As FoodPackageView) As cParticipantRX
-        Return CType(ShellHarness.Member(view, "CurrentParticipantRX"), cParticipantRX)
-    End Function
-
-    Private Shared Function Ctl(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
-        Return ShellHarness.Find(Of T)(parent, name)
-    End Function
-
-    Private Shared Function Grid(ByVal view As FoodPackageView) As WICDataGridView
-        Return Ctl(Of WICDataGridView)(view, "grdFoodPackage")
-    End Function
-
     Private Shared Function Source(ByVal view As FoodPackageView) As Object
         Return CType(ShellHarness.Member(view, "bsContent"), BindingSource).DataSource
     End Function
@@ -289,53 +277,11 @@ Public Class ProrationTests
         Return CDec(ds.Tables(0).Rows(row)(fi))
     End Function
 
-    Private Shared Function Enabled(ByVal view As Control, ByVal name As String) As Boolean
-        Return Ctl(Of Control)(view, name).Enabled
-    End Function
-
     ''' <summary>Clicks a view's radio button (Full, 2/3 or 1/3).</summary>
     Private Shared Sub Show(ByVal view As FoodPackageView, ByVal name As String)
         Ctl(Of RadioButton)(view, name).Checked = True
         Application.DoEvents()
     End Sub
-
-    Private Shared Sub Click(ByVal view As Control, ByVal name As String)
-        Ctl(Of Button)(view, name).PerformClick()
-        Application.DoEvents()
-    End Sub
-
-    Private Shared Function Messages(ByVal shell As ShellHarness) As String()
-        Return shell.Form.Messages.Items.Cast(Of String)().ToArray()
-    End Function
-
-    ''' <summary>A mouse click on the cell, as the grid reports it.</summary>
-    Private Shared Sub ClickCell(ByVal grid As DataGridView, ByVal column As String, ByVal row As Integer)
-        grid.CurrentCell = grid.Rows(row).Cells(column)
-        GetType(DataGridView).GetMethod("OnCellMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellMouseEventArgs(grid.Columns(column).Index, row, 1, 1, New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0))})
-    End Sub
-
-    ''' <summary>Clicks the cell, edits it (combo value or text) and ends the edit.</summary>
-    Private Shared Sub Enter(ByVal grid As DataGridView, ByVal column As String, ByVal row As Integer, ByVal value As Object)
-        ClickCell(grid, column, row)
-        If Not grid.IsCurrentCellInEditMode Then Assert.True(grid.BeginEdit(True))
-        If TypeOf grid.EditingControl Is ComboBox Then
-            CType(grid.EditingControl, ComboBox).SelectedValue = value
-        Else
-            grid.EditingControl.Text = CStr(value)
-        End If
-        Assert.True(grid.EndEdit())
-        Application.DoEvents()
-    End Sub
-
-    ''' <summary>Adds a food row on the full view and fills category, item and month by number.</summary>
-    Private Shared Function AddFood(ByVal view As FoodPackageView, ByVal category As Integer, ByVal container As Integer, ByVal month As String) As Integer
-        Click(view, "btnAddFood")
-        Dim row As Integer = Grid(view).CurrentCell.RowIndex
-        Enter(Grid(view), "colCategory", row, New Guid("10000000-0000-0000-0000-" & category.ToString("000000000000")))
-        Enter(Grid(view), "colItem", row, New Guid("30000000-0000-0000-0000-" & container.ToString("000000000000")))
-        Enter(Grid(view), "colMonth", row, month)
-        Return row
-    End Function
 
     ''' <summary>Prorates one row as the presenter does and returns the FI outputs (checking TotalQtyOut).</summary>
     Private Shared Function Prorate(ByVal rules As IFoodRuleService, ByVal level As Byte, ByVal itemID As Guid, ByVal qtys As Decimal(),

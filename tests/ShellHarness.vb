@@ -86,3 +86,68 @@ Public Class ShellHarness
     End Sub
 
 End Class
+
+''' <summary>
+''' What a user does on the Food Package screen and its grid, for the tests that edit packages.
+''' </summary>
+Public Module ScreenActions
+
+    Public Function Current(ByVal view As TALMEBEX.Food.FoodPackage.FoodPackageView) As TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities.cParticipantRX
+        Return CType(ShellHarness.Member(view, "CurrentParticipantRX"), TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities.cParticipantRX)
+    End Function
+
+    Public Function Ctl(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
+        Return ShellHarness.Find(Of T)(parent, name)
+    End Function
+
+    Public Function Grid(ByVal view As TALMEBEX.Food.FoodPackage.FoodPackageView) As TALMEBEX.Infrastructure.Control.WICDataGridView
+        Return Ctl(Of TALMEBEX.Infrastructure.Control.WICDataGridView)(view, "grdFoodPackage")
+    End Function
+
+    Public Function Enabled(ByVal view As Control, ByVal name As String) As Boolean
+        Return Ctl(Of Control)(view, name).Enabled
+    End Function
+
+    Public Sub Click(ByVal view As Control, ByVal name As String)
+        Ctl(Of Button)(view, name).PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>The messages the shell shows.</summary>
+    Public Function Messages(ByVal shell As ShellHarness) As String()
+        Return shell.Form.Messages.Items.Cast(Of String)().ToArray()
+    End Function
+
+    ''' <summary>A mouse click on the cell, as the grid reports it.</summary>
+    Public Sub ClickCell(ByVal grid As DataGridView, ByVal column As String, ByVal row As Integer)
+        grid.CurrentCell = grid.Rows(row).Cells(column)
+        GetType(DataGridView).GetMethod("OnCellMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellMouseEventArgs(grid.Columns(column).Index, row, 1, 1, New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0))})
+    End Sub
+
+    ''' <summary>Clicks the cell, edits it (combo value, text, check box) and ends the edit.</summary>
+    Public Sub Enter(ByVal grid As DataGridView, ByVal column As String, ByVal row As Integer, ByVal value As Object)
+        ClickCell(grid, column, row)
+        If Not grid.IsCurrentCellInEditMode Then Xunit.Assert.True(grid.BeginEdit(True))
+        If TypeOf grid.EditingControl Is ComboBox Then
+            CType(grid.EditingControl, ComboBox).SelectedValue = value
+        ElseIf grid.EditingControl IsNot Nothing Then
+            grid.EditingControl.Text = CStr(value)
+        Else
+            CType(grid.CurrentCell, IDataGridViewEditingCell).EditingCellFormattedValue = value
+            grid.NotifyCurrentCellDirty(True)
+        End If
+        Xunit.Assert.True(grid.EndEdit())
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>Adds a food row on the full view and fills category, item (container) and month by number.</summary>
+    Public Function AddFood(ByVal view As TALMEBEX.Food.FoodPackage.FoodPackageView, ByVal category As Integer, ByVal container As Integer, ByVal month As String) As Integer
+        Click(view, "btnAddFood")
+        Dim row As Integer = Grid(view).CurrentCell.RowIndex
+        Enter(Grid(view), "colCategory", row, New Guid("10000000-0000-0000-0000-" & category.ToString("000000000000")))
+        Enter(Grid(view), "colItem", row, New Guid("30000000-0000-0000-0000-" & container.ToString("000000000000")))
+        Enter(Grid(view), "colMonth", row, month)
+        Return row
+    End Function
+
+End Module
