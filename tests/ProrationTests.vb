@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 Imports Xunit
