@@ -28,24 +28,6 @@ Public Class FoodRowTests
         Return data("AllParticipants")(participant)("cParticipantRXList")(package)
     End Function
 
-    ''' <summary>
-    ''' A shell on a data copy where Maria's and Sofia's current packages begin today, then changed
-    ''' by change; parameters: pairs of texts replaced in SystemParameters.json.
-    ''' </summary>
-    Private Shared Function Start(change As Action(Of JObject), ParamArray parameters() As String) As ShellHarness
-        Return New ShellHarness(Sub(folder)
-                                    Dim file As String = Path.Combine(folder, "Family.json")
-                                    Dim data As JObject = JObject.Load(New JsonTextReader(New StringReader(IO.File.ReadAllText(file))) With {.DateParseHandling = DateParseHandling.None})
-                                    Rx(data, 0, 1)("EffectiveBegDt") = Date.Today.ToString("s")
-                                    Rx(data, 1, 0)("EffectiveBegDt") = Date.Today.ToString("s")
-                                    If change IsNot Nothing Then change(data)
-                                    IO.File.WriteAllText(file, data.ToString())
-                                    For i As Integer = 0 To parameters.Length - 1 Step 2
-                                        StartTests.ReplaceInFile(folder, "SystemParameters.json", parameters(i), parameters(i + 1))
-                                    Next
-                                End Sub)
-    End Function
-
     ''' <summary>Opens the screen, moves to the participant's last package and clicks Edit.</summary>
     Private Shared Function Edit(shell As ShellHarness, Optional participant As Integer = 0, Optional topic As String = EventTopicNames.PaperOnlyFoodPackage) As FoodPackageView
         Dim view As FoodPackageView = shell.Open(topic)

@@ -241,23 +241,6 @@ Public Class ProrationTests
         Next
     End Sub
 
-    ''' <summary>
-    ''' A shell on a data copy where Maria's current package begins today (so it can be edited),
-    ''' changed by change; parameters: pairs of texts replaced in SystemParameters.json.
-    ''' </summary>
-    Private Shared Function Start(ByVal change As Action(Of JObject), ParamArray ByVal parameters() As String) As ShellHarness
-        Return New ShellHarness(Sub(folder)
-                                    Dim file As String = Path.Combine(folder, "Family.json")
-                                    Dim data As JObject = JObject.Load(New JsonTextReader(New StringReader(IO.File.ReadAllText(file))) With {.DateParseHandling = DateParseHandling.None})
-                                    Rx(data)("EffectiveBegDt") = Date.Today.ToString("s")
-                                    If change IsNot Nothing Then change(data)
-                                    IO.File.WriteAllText(file, data.ToString())
-                                    For i As Integer = 0 To parameters.Length - 1 Step 2
-                                        StartTests.ReplaceInFile(folder, "SystemParameters.json", parameters(i), parameters(i + 1))
-                                    Next
-                                End Sub)
-    End Function
-
     ''' <summary>Opens the screen on Maria's current package and clicks the navigator's Edit (or button).</summary>
     Private Shared Function Edit(ByVal shell As ShellHarness, Optional ByVal button As String = "btnEdit") As FoodPackageView
         Dim view As FoodPackageView = shell.Open(EventTopicNames.PaperOnlyFoodPackage)

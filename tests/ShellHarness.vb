@@ -92,6 +92,24 @@ End Class
 ''' </summary>
 Public Module ScreenActions
 
+    ''' <summary>
+    ''' A shell on a data copy where Maria's and Sofia's current packages begin today, then changed
+    ''' by change; parameters: pairs of texts replaced in SystemParameters.json.
+    ''' </summary>
+    Public Function Start(ByVal change As Action(Of Newtonsoft.Json.Linq.JObject), ParamArray ByVal parameters() As String) As ShellHarness
+        Return New ShellHarness(Sub(folder)
+                                    Dim file As String = Path.Combine(folder, "Family.json")
+                                    Dim data As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Load(New Newtonsoft.Json.JsonTextReader(New StringReader(IO.File.ReadAllText(file))) With {.DateParseHandling = Newtonsoft.Json.DateParseHandling.None})
+                                    data("AllParticipants")(0)("cParticipantRXList")(1)("EffectiveBegDt") = Date.Today.ToString("s")
+                                    data("AllParticipants")(1)("cParticipantRXList")(0)("EffectiveBegDt") = Date.Today.ToString("s")
+                                    If change IsNot Nothing Then change(data)
+                                    IO.File.WriteAllText(file, data.ToString())
+                                    For i As Integer = 0 To parameters.Length - 1 Step 2
+                                        StartTests.ReplaceInFile(folder, "SystemParameters.json", parameters(i), parameters(i + 1))
+                                    Next
+                                End Sub)
+    End Function
+
     Public Function Current(ByVal view As TALMEBEX.Food.FoodPackage.FoodPackageView) As TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities.cParticipantRX
         Return CType(ShellHarness.Member(view, "CurrentParticipantRX"), TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities.cParticipantRX)
     End Function
