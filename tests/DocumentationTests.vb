@@ -238,6 +238,11 @@ Public Class DocumentationTests
                                  End Sub)
             Dim column As DataGridViewComboBoxColumn = CType(CType(Field(view, "grdFoodPackage"), DataGridView).Columns("colMedDocID"), DataGridViewComboBoxColumn)
             Assert.Equal({"", "1"}, CType(column.DataSource, IEnumerable(Of cMedicalDocumentation)).Select(Function(d) d.DisplayMedDocNr))
+            ' A row that was there before offers the new list too.
+            Dim foods As DataGridView = Grid(view)
+            ClickCell(foods, "colMedDocID", 1)
+            Assert.True(foods.BeginEdit(True))
+            Assert.Equal({"", "1"}, CType(foods.EditingControl, ComboBox).Items.Cast(Of cMedicalDocumentation)().Select(Function(d) d.DisplayMedDocNr))
             Assert.DoesNotContain("Medical Documentation is required.", shell.Form.Messages.Items.Cast(Of String)())
         End Using
     End Sub

@@ -214,6 +214,21 @@ Public Class PackageTests
     End Sub
 
     <Fact>
+    Public Sub EditAgainAfterSavingAPackageWithAnInvalidRow()
+        Using shell As New ShellHarness()
+            Dim view As FoodPackageView = OpenOn(shell, Diego)
+            Nav(view).cboNavigator.SelectedIndex = 1
+            Click(shell, view, "btnEdit")
+            Tick(shell, view, "chkSpecialDiet", True)
+            shell.Answering(DialogResult.OK, Sub() shell.Form.Fire(CommandNames.Save))
+            Assert.Equal("Saved", shell.Form.StatusLabel.Text)
+            Click(shell, view, "btnEdit")
+            Assert.False(CBool(ShellHarness.Member(view, "_readOnly")))
+            Assert.Contains("Medical Documentation is required.", shell.Form.Messages.Items.Cast(Of String)())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CopyClonesPackageAsNewEditablePackage()
         Using shell As New ShellHarness()
             Dim view As FoodPackageView = OpenOn(shell, Sofia)

@@ -187,8 +187,12 @@ Namespace TALMEBEX.Infrastructure.Control
             MyBase.OnRowsRemoved(e)
         End Sub
 
+        ''' <summary>
+        ''' A freshly bound grid has no half-entered row.
+        ''' </summary>
         Protected Overrides Sub OnDataSourceChanged(ByVal e As EventArgs)
             RowEditing = -1
+            _rowValid = True
             _source = TryCast(DataSource, BindingSource)
             MyBase.OnDataSourceChanged(e)
         End Sub
@@ -219,10 +223,21 @@ Namespace TALMEBEX.Infrastructure.Control
         End Class
 
         ''' <summary>
-        ''' The ValueMember of the item chosen in the editor is stored.
+        ''' The ValueMember of the item chosen in the editor is stored; the cell offers its column's
+        ''' current list (Mono's column gives a new list to its template cell only).
         ''' </summary>
         Private Class ComboBoxValueCell
             Inherits DataGridViewComboBoxCell
+
+            Public Overrides Property DataSource As Object
+                Get
+                    Dim column As DataGridViewComboBoxColumn = TryCast(OwningColumn, DataGridViewComboBoxColumn)
+                    Return If(column Is Nothing OrElse column.CellTemplate Is Me, MyBase.DataSource, column.DataSource)
+                End Get
+                Set(ByVal value As Object)
+                    MyBase.DataSource = value
+                End Set
+            End Property
 
             Public Overrides Function ParseFormattedValue(ByVal formattedValue As Object, ByVal cellStyle As DataGridViewCellStyle, ByVal formattedValueTypeConverter As TypeConverter, ByVal valueTypeConverter As TypeConverter) As Object
                 Dim editor As ComboBox = TryCast(DataGridView?.EditingControl, ComboBox)
