@@ -36,12 +36,13 @@ Public Module ShellApplication
         Dim root As New WorkItem
         Dim foodRules As New FoodRuleController.FoodRuleService(dataFolder)
         Dim codes As New CodeController.CodeService(dataFolder)
+        Dim systemParameters As New SystemParameterController.SystemParameterService(dataFolder)
         With root.Services
-            .Add(Of ISystemParameterService)(New SystemParameterController.SystemParameterService(dataFolder))
+            .Add(Of ISystemParameterService)(systemParameters)
             .Add(Of ICodeService)(codes)
             .Add(Of IErrorMessageService)(New ErrorMessageController.ErrorMessageService(dataFolder))
             .Add(Of IFoodRuleService)(foodRules)
-            .Add(Of IClinicServicesDataModuleService)(New ClinicServicesDataModule.ClinicServicesDataModuleService(dataFolder, foodRules, codes))
+            .Add(Of IClinicServicesDataModuleService)(New ClinicServicesDataModule.ClinicServicesDataModuleService(dataFolder, foodRules, codes, systemParameters))
             .Add(Of ISecurityService)(New SecurityController.SecurityService(dataFolder))
             .Add(Of IUserService)(New UserController.UserService(dataFolder))
             .Add(Of ICacheConfigService)(New CacheConfigController.CacheConfigService(dataFolder))

@@ -27,8 +27,8 @@ Public Class ShellForm
         Size = New Size(1200, 860)
         Dim menu As New MenuStrip
         Dim foods As New ToolStripMenuItem("&Foods")
-        foods.DropDownItems.Add("&Paper-Only Food Package", Nothing, Sub() Fire(EventTopicNames.PaperOnlyFoodPackage))
-        foods.DropDownItems.Add("&EBT-Only Food Package", Nothing, Sub() Fire(EventTopicNames.EBTOnlyFoodPackage))
+        foods.DropDownItems.Add("&Paper-Only Food Package", Nothing, Sub() Open(EventTopicNames.PaperOnlyFoodPackage))
+        foods.DropDownItems.Add("&EBT-Only Food Package", Nothing, Sub() Open(EventTopicNames.EBTOnlyFoodPackage))
         menu.Items.Add(foods)
         Dim tools As New ToolStrip
         tools.Items.Add(CommandNames.Save, Nothing, Sub() Fire(CommandNames.Save))
@@ -56,6 +56,15 @@ Public Class ShellForm
     ''' </summary>
     Public Sub Fire(ByVal topic As String)
         _rootWorkItem.EventTopics(topic).Fire(Me, System.EventArgs.Empty, _rootWorkItem, PublicationScope.Global)
+    End Sub
+
+    ''' <summary>
+    ''' Opens a menu node's screen; the main workspace shows one screen at a time, so the screen
+    ''' shown is closed first through the Close command.
+    ''' </summary>
+    Public Sub Open(ByVal topic As String)
+        If MainWorkspace.ActiveSmartPart IsNot Nothing Then Fire(CommandNames.Close)
+        Fire(topic)
     End Sub
 
     <EventSubscription(EventTopicNames.StatusUpdate, Thread:=ThreadOption.UserInterface)> _

@@ -9,6 +9,7 @@ Imports TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities
 Imports TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities.Custom
 Imports TALMEBEX.ClinicServicesDataModule.Interface.Services
 Imports TALMEBEX.FoodRuleController.Interface.Services
+Imports TALMEBEX.SystemParameterController.Interface.Services
 
 ''' <summary>
 ''' The 2/3 and 1/3 proration rule on single rows over the sample food rules, the whole-package
@@ -117,6 +118,25 @@ Public Class ProrationTests
             Assert.Equal({0L, 1L, 2L, 3L, 4L}, rx.cParticipantRxProdContainerList.Select(Function(c) c.ContainerDuplicationNr.Value).ToArray())
             Assert.Equal(New Guid("75000000-0000-0000-0000-000000000009"), rx.cParticipantRxProdContainerList(2).MedDoc_ID)
             Assert.Equal(New Guid("30000000-0000-0000-0000-000000000006"), rx.cParticipantRxProdContainerDeletedList.Single().PCon_ID)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FormulaRowsMixTheirFIsOnlyWhenTheRegisteredParameterSaysSo()
+        Using shell As New ShellHarness()
+            Dim data As IClinicServicesDataModuleService = shell.Root.Services.Get(Of IClinicServicesDataModuleService)()
+            Dim rx As cParticipantRX = data.BenefitFamily.AllParticipants(1).cParticipantRXList(0)
+            Dim full As DataTable = rx.RxFoodPackage.Tables(0)
+            For n As Integer = 1 To 3
+                full.Rows(0)("F" & n) = 2D
+            Next
+            full.ImportRow(full.Rows(0))
+            Dim twoThird As Func(Of Decimal()) = Function() Enumerable.Range(1, 3).Select(Function(n) CDec(rx.TwoThirdRxFoodPackage.Tables(0).Rows(0)("F" & n))).ToArray()
+            data.ProrateAndParseRxDataset(rx, rx.RxFoodPackage, String.Empty, True)
+            Assert.Equal({1D, 1D, 1D}, twoThird())
+            shell.Root.Services.Get(Of ISystemParameterService)().GetSystemParameter("Food.FormulaMixedFIs").CharacterValue = "yes"
+            data.ProrateAndParseRxDataset(rx, rx.RxFoodPackage, String.Empty, True)
+            Assert.Equal({1D, 2D, 1D}, twoThird())
         End Using
     End Sub
 

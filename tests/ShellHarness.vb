@@ -31,10 +31,10 @@ Public Class ShellHarness
     End Sub
 
     ''' <summary>
-    ''' Fires a menu node or command as the shell's menu does, answering message boxes with answer.
+    ''' Opens a menu node as the shell's menu does, answering message boxes with answer.
     ''' </summary>
     Public Function Open(ByVal topic As String, Optional ByVal answer As DialogResult = DialogResult.OK) As TALMEBEX.Food.FoodPackage.FoodPackageView
-        Answering(answer, Sub() Form.Fire(topic))
+        Answering(answer, Sub() Form.Open(topic))
         Application.DoEvents()
         Return TryCast(Form.MainWorkspace.ActiveSmartPart, TALMEBEX.Food.FoodPackage.FoodPackageView)
     End Function

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports Newtonsoft.Json.Linq
 Imports Xunit
 Imports TALMEBEX.Food.FoodPackage
 Imports TALMEBEX.Infrastructure.Control
@@ -26,7 +27,16 @@ Public Class StartTests
 
     <Fact>
     Public Sub PaperOnlyNodeShowsCurrentParticipantAndPackage()
-        Using shell As New ShellHarness()
+        ' Maria's packages stored latest first are listed by their begin dates.
+        Using shell As New ShellHarness(Sub(folder)
+                                            Dim path As String = IO.Path.Combine(folder, "Family.json")
+                                            Dim family As JObject = JObject.Parse(File.ReadAllText(path))
+                                            Dim packages As JArray = CType(family.SelectToken("AllParticipants[0].cParticipantRXList"), JArray)
+                                            Dim first As JToken = packages(0)
+                                            first.Remove()
+                                            packages.Add(first)
+                                            File.WriteAllText(path, family.ToString())
+                                        End Sub)
             Dim view As FoodPackageView = shell.Open(EventTopicNames.PaperOnlyFoodPackage)
             Assert.Same(view, shell.Form.MainWorkspace.ActiveSmartPart)
             Assert.Equal("Breastfeeding", Header(view, "lblCategoryData"))
@@ -42,6 +52,21 @@ Public Class StartTests
             Assert.True(ShellHarness.Find(Of Label)(view, "lblFoodPackageStatusVerified").Visible)
             Assert.Equal("Monthly", ShellHarness.Find(Of ComboBox)(view, "cboFBIssuance").Text)
             Assert.Equal("Ready", shell.Form.StatusLabel.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ANodeChosenWhileTheScreenIsOpenClosesItFirst()
+        Using shell As New ShellHarness()
+            Dim rx As cParticipantRX = CType(Packages(shell.Open(EventTopicNames.PaperOnlyFoodPackage)).Current, cParticipantRX)
+            Dim items As Object() = rx.RxFoodPackage.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) r("ItemDescription")).ToArray()
+            Dim view As FoodPackageView = shell.Open(EventTopicNames.EBTOnlyFoodPackage)
+            Assert.Equal({CObj(view)}, shell.Form.MainWorkspace.SmartParts)
+            Assert.Equal(items, rx.RxFoodPackage.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) r("ItemDescription")).ToArray())
+            Assert.Equal("Pregnant Standard", rx.Name)
+            shell.Form.Fire(CommandNames.Save)
+            Assert.Equal("Saved", shell.Form.StatusLabel.Text)
+            Assert.Contains("""Pregnant Standard""", File.ReadAllText(Path.Combine(shell.DataFolder, "Family.json")))
         End Using
     End Sub
 
@@ -104,7 +129,7 @@ Public Class StartTests
     End Sub
 
     Friend Shared Sub ReplaceInFile(ByVal folder As String, ByVal file As String, ByVal oldText As String, ByVal newText As String)
-        Dim path As String = System.IO.Path.Combine(folder, file)
+        Dim path As String = IO.Path.Combine(folder, file)
         System.IO.File.WriteAllText(path, System.IO.File.ReadAllText(path).Replace(oldText, newText))
     End Sub
 

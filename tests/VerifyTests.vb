@@ -111,12 +111,14 @@ Public Class VerifyTests
     <Fact>
     Public Sub ExtraMonthMovesTheSwitchToTheNextPeriod()
         ' Sofia is 3 months old today and 4 on the next period's first day (another profile). A
-        ' non-admin opening the screen gets the package switches.
+        ' non-admin opening the screen gets the package switches. Calendar periods begin on day 1
+        ' whatever the family's floating day.
         Dim nextPeriod As Date = New Date(Date.Today.Year, Date.Today.Month, 1).AddMonths(1)
         For Each issued As Boolean In {True, False}
             Using shell As New ShellHarness(Sub(f)
                                                 StaffSignedIn(f, "90000000-0000-0000-0000-000000000002")
                                                 EditFamily(f, Sub(family)
+                                                                  family("FloatingDayNr") = 20
                                                                   family("AllParticipants")(1)("BirthDt") = Iso(nextPeriod.AddMonths(-4))
                                                                   For Each issuance As JToken In family.SelectTokens("AllParticipants[*].cParticipantEBTIssuanceList[*]")
                                                                       issuance("FirstUseDtAsSaved") = Iso(If(issued, nextPeriod.AddMonths(-1), nextPeriod.AddMonths(-2)))

@@ -1,3 +1,4 @@
+Imports System.ComponentModel
 Imports System.IO
 Imports System.Reflection
 Imports Newtonsoft.Json
@@ -8,6 +9,7 @@ Imports TALMEBEX.CodeController.Interface.Services
 Imports TALMEBEX.FoodRuleController.Interface.BusinessEntities
 Imports TALMEBEX.FoodRuleController.Interface.Services
 Imports TALMEBEX.Infrastructure.Interface.BusinessEntities
+Imports TALMEBEX.SystemParameterController.Interface.Services
 
 Namespace TALMEBEX.ClinicServicesDataModule
 
@@ -42,6 +44,7 @@ Namespace TALMEBEX.ClinicServicesDataModule
         Private ReadOnly _familyPath As String
         Private ReadOnly _foodRuleService As IFoodRuleService
         Private ReadOnly _codeService As ICodeService
+        Private ReadOnly _systemParameterService As ISystemParameterService
         Private _benefitFamily As cBenefitFamily
         Private _currentParticipant As cParticipant
         Private _currentParticipantRx As cParticipantRX
@@ -53,12 +56,14 @@ Namespace TALMEBEX.ClinicServicesDataModule
 
         ''' <summary>
         ''' Reads dataFolder\Family.json. The food rules are attached to every package; the code
-        ''' service gives the breastfeeding level texts (table 34).
+        ''' service gives the breastfeeding level texts (table 34); the system parameters give the
+        ''' issuance cycle and whether formula FIs may be mixed.
         ''' </summary>
-        Public Sub New(ByVal dataFolder As String, ByVal foodRuleService As IFoodRuleService, ByVal codeService As ICodeService)
+        Public Sub New(ByVal dataFolder As String, ByVal foodRuleService As IFoodRuleService, ByVal codeService As ICodeService, ByVal systemParameterService As ISystemParameterService)
             _familyPath = Path.Combine(dataFolder, FamilyFile)
             _foodRuleService = foodRuleService
             _codeService = codeService
+            _systemParameterService = systemParameterService
             RefreshFamily()
         End Sub
 
@@ -153,12 +158,14 @@ Namespace TALMEBEX.ClinicServicesDataModule
         End Sub
 
         ''' <summary>
-        ''' The issuance period holding referenceDate: the calendar month, or with a floating day
-        ''' above 1 the month from that day (the month's last day when shorter). Example: floating
-        ''' day 15 and 10 March give 15 February to 14 March.
+        ''' The issuance period holding referenceDate: the calendar month in the calendar cycle
+        ''' (FI.FoodIssuanceCycle CALENDAR), else the month from the family's floating day (the
+        ''' month's last day when shorter). Example: floating day 15 and 10 March give 15 February to
+        ''' 14 March.
         ''' </summary>
         Public Sub DetermineIssuanceDates(ByVal referenceDate As Date, ByRef periodStart As Date, ByRef periodEnd As Date) Implements IClinicServicesDataModuleService.DetermineIssuanceDates
-            Dim dayNr As Integer = Math.Max(1, _benefitFamily.FamilyFloatingDayToUse())
+            Dim isCalendar As Boolean = UCase(_systemParameterService.GetSystemParameter("FI.FoodIssuanceCycle").CharacterValue) = "CALENDAR"
+            Dim dayNr As Integer = If(isCalendar, 1, Math.Max(1, _benefitFamily.FamilyFloatingDayToUse()))
             Dim startIn As Func(Of Date, Date) = Function(d) New Date(d.Year, d.Month, Math.Min(dayNr, Date.DaysInMonth(d.Year, d.Month)))
             periodStart = startIn(referenceDate)
             If periodStart > referenceDate.Date Then periodStart = startIn(referenceDate.AddMonths(-1))
@@ -242,7 +249,7 @@ Namespace TALMEBEX.ClinicServicesDataModule
         ''' modelName as Name when it is not empty and is marked DataSetChanged.
         ''' </summary>
         Public Sub ProrateAndParseRxDataset(ByVal rx As cParticipantRX, ByVal rxDataset As DataSet, ByVal modelName As String, ByVal prorateOnly As Boolean) Implements IClinicServicesDataModuleService.ProrateAndParseRxDataset
-            Dim mixedParam = New Global.TALMEBEX.SystemParameterController.SystemParameterService(Path.GetDirectoryName(_familyPath)).GetSystemParameter("Food.FormulaMixedFIs")
+            Dim mixedParam = _systemParameterService.GetSystemParameter("Food.FormulaMixedFIs")
             Dim noMixIDs As New List(Of Guid)
             If mixedParam Is Nothing OrElse If(mixedParam.CharacterValue, String.Empty).Trim.ToLower <> "yes" Then
                 noMixIDs = _foodRuleService.GetFoodCategories(False, False).Where(Function(c) c.FormulaIn OrElse c.MedicalFoodIn.GetValueOrDefault()).Select(Function(c) c.ID).ToList()
@@ -309,13 +316,15 @@ Namespace TALMEBEX.ClinicServicesDataModule
         End Function
 
         ''' <summary>
-        ''' Reads the family from the data file, keeping the current participant when still shown.
+        ''' Reads the family from the data file, keeping the current participant when still shown;
+        ''' each participant's packages are kept in effective-date order.
         ''' </summary>
         Public Sub RefreshFamily() Implements IClinicServicesDataModuleService.RefreshFamily
             Dim currentID As Guid? = _currentParticipant?.ID
             _benefitFamily = JsonConvert.DeserializeObject(Of cBenefitFamily)(File.ReadAllText(_familyPath), _settings)
             _benefitFamily.ShowingOverAgeAndDeceased = _showingOverAgeAndDeceased
             For Each participant As cParticipant In _benefitFamily.AllParticipants
+                participant.cParticipantRXList.SortList("EffectiveBegDt", ListSortDirection.Ascending)
                 For Each rx As cParticipantRX In participant.cParticipantRXList
                     rx.FoodRuleService = _foodRuleService
                     rx.PartEBTIssuance = participant.cParticipantEBTIssuanceList.LastOrDefault(Function(i) i.PRx_ID = rx.ID)
