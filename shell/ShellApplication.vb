@@ -44,7 +44,7 @@ Public Module ShellApplication
             .Add(Of IFoodRuleService)(foodRules)
             .Add(Of IClinicServicesDataModuleService)(New ClinicServicesDataModule.ClinicServicesDataModuleService(dataFolder, foodRules, codes, systemParameters))
             .Add(Of ISecurityService)(New SecurityController.SecurityService(dataFolder))
-            .Add(Of IUserService)(New UserController.UserService(dataFolder))
+            .Add(Of IUserService)(New UserController.UserService())
             .Add(Of ICacheConfigService)(New CacheConfigController.CacheConfigService(dataFolder))
             .Add(Of IProfileFallbackService)(New ProfileFallbackController.ProfileFallbackService(dataFolder))
             .Add(Of IEntityTranslatorService)(New EntityTranslatorService())

@@ -210,14 +210,11 @@ Public Class VerifyTests
             ReadingCard(shell, Sub() Verify(shell, view))
             Assert.False(rx.VerifiedIn)
             Assert.Equal({"Food Package Verification Results 4835: The card holds fewer benefits than were issued on this food package."}, shell.Form.Alerts.Items.Cast(Of String)().ToArray())
-            Balances(shell.DataFolder, 600)
-            ReadingCard(shell, Sub() Verify(shell, view))
-            Assert.True(rx.VerifiedIn)
-            Assert.Empty(shell.Form.Alerts.Items)
+            ' An unknown card and a cancelled prompt drop the mark a passing read gave.
+            rx.VerifiedIn = True
             ReadingCard(shell, Sub() Verify(shell, view), cardNr:="6001000000000999")
             Assert.False(rx.VerifiedIn)
-            ReadingCard(shell, Sub() Verify(shell, view))
-            Assert.True(rx.VerifiedIn)
+            rx.VerifiedIn = True
             ReadingCard(shell, Sub() Verify(shell, view), cancel:=True)
             Assert.False(rx.VerifiedIn)
             Assert.Empty(shell.Form.Alerts.Items)

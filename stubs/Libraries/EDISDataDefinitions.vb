@@ -9,7 +9,6 @@ Namespace EDISDataDefinitions
     ''' </summary>
     Public Class BenefitsData
 
-        Public Property CardNumber As String
         Public Property ItemCode As New List(Of String)
         Public Property AvailableUnits As New List(Of String)
 

@@ -12,13 +12,9 @@ Namespace Microsoft.Practices.CompositeUI.EventBroker
 
     Public Enum PublicationScope
         [Global]
-        WorkItem
-        Descendants
     End Enum
 
     Public Enum ThreadOption
-        Publisher
-        Background
         UserInterface
     End Enum
 
@@ -111,8 +107,8 @@ Namespace Microsoft.Practices.CompositeUI.EventBroker
         End Property
 
         ''' <summary>
-        ''' Calls every subscriber in subscription order (Background ones on the thread pool, whose
-        ''' failures stay there); failures are rethrown afterwards as an EventTopicException.
+        ''' Calls every subscriber in subscription order; failures are rethrown afterwards as an
+        ''' EventTopicException.
         ''' The work item and scope are not used: every scope is global.
         ''' </summary>
         Public Sub Fire(sender As Object, e As System.EventArgs, workItem As WorkItem, scope As PublicationScope)
@@ -176,9 +172,7 @@ Namespace Microsoft.Practices.CompositeUI.EventBroker
 
             Public Sub Invoke(sender As Object, e As System.EventArgs)
                 Dim args = New Object() {sender, e}
-                If _thread = ThreadOption.Background Then
-                    Tasks.Task.Run(Sub() Builder.Unwrap(Function() _method.Invoke(Target, args)))
-                ElseIf _thread = ThreadOption.UserInterface AndAlso _context IsNot Nothing AndAlso System.Threading.Thread.CurrentThread.ManagedThreadId <> _threadId Then
+                If _thread = ThreadOption.UserInterface AndAlso _context IsNot Nothing AndAlso System.Threading.Thread.CurrentThread.ManagedThreadId <> _threadId Then
                     _context.Send(Sub(state) Builder.Unwrap(Function() _method.Invoke(Target, args)), Nothing)
                 Else
                     Builder.Unwrap(Function() _method.Invoke(Target, args))

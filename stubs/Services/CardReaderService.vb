@@ -49,7 +49,7 @@ Namespace TALMEBEX.CardReaderController
             Dim known As Boolean = cardNr IsNot Nothing AndAlso cards.TryGetValue(cardNr, balances)
             RaiseEvent TransactionSuccess(Me, New EventArgs(Of Boolean)(known))
             If known Then
-                RaiseEvent BenefitsRead(Me, New EventArgs(Of BenefitsData)(New BenefitsData With {.CardNumber = cardNr, .ItemCode = balances.Keys.ToList(),
+                RaiseEvent BenefitsRead(Me, New EventArgs(Of BenefitsData)(New BenefitsData With {.ItemCode = balances.Keys.ToList(),
                                                                                                    .AvailableUnits = balances.Values.Select(Function(u) (u / divisor).ToString()).ToList()}))
             End If
         End Sub

@@ -24,7 +24,6 @@ Namespace TALMEBEX.Infrastructure.Interface.Constants
     ''' Extension sites of the shell; the modules' UIExtensionSiteNames inherit them.
     ''' </summary>
     Public Class UIExtensionSiteNames
-        Public Const MainMenu As String = "MainMenu"
     End Class
 
     ''' <summary>

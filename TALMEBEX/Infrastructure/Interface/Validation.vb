@@ -17,7 +17,7 @@ Namespace TALMEBEX.Infrastructure.Interface
         End Sub
 
         Public Sub New(ByVal parameters As List(Of String), ByVal messageNumber As String, ByVal target As Object, ByVal key As String, ByVal tag As String, ByVal validator As Object)
-            MyBase.New(messageNumber, target, key, tag, validator)
+            MyBase.New(messageNumber)
             _parameters = If(parameters Is Nothing, New String() {}, parameters.ToArray())
         End Sub
 
