@@ -129,7 +129,7 @@ Public Class StartTests
     End Sub
 
     Friend Shared Sub ReplaceInFile(ByVal folder As String, ByVal file As String, ByVal oldText As String, ByVal newText As String)
-        Dim path As String = IO.Path.Combine(folder, file)
+        Dim path As String = System.IO.Path.Combine(folder, file)
         System.IO.File.WriteAllText(path, System.IO.File.ReadAllText(path).Replace(oldText, newText))
     End Sub
 
