@@ -27,17 +27,6 @@ Public Class PackageTests
         Return New Guid("40000000-0000-0000-0000-00000000000" & nr)
     End Function
 
-    ''' <summary>Changes a data file of the test's copy (dates kept as text).</summary>
-    Private Shared Sub EditJson(ByVal folder As String, ByVal file As String, ByVal edit As Action(Of JToken))
-        Dim fullPath As String = Path.Combine(folder, file)
-        Dim json As JToken
-        Using reader As New JsonTextReader(New StringReader(System.IO.File.ReadAllText(fullPath))) With {.DateParseHandling = DateParseHandling.None}
-            json = JToken.ReadFrom(reader)
-        End Using
-        edit(json)
-        System.IO.File.WriteAllText(fullPath, json.ToString())
-    End Sub
-
     Private Shared Sub EditParticipant(ByVal folder As String, ByVal index As Integer, ByVal edit As Action(Of JToken))
         EditJson(folder, "Family.json", Sub(j) edit(j("AllParticipants")(index)))
     End Sub

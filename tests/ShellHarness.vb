@@ -110,6 +110,17 @@ Public Module ScreenActions
                                 End Sub)
     End Function
 
+    ''' <summary>Changes a data file of the test's copy (dates kept as text).</summary>
+    Public Sub EditJson(ByVal folder As String, ByVal file As String, ByVal edit As Action(Of Newtonsoft.Json.Linq.JToken))
+        Dim fullPath As String = Path.Combine(folder, file)
+        Dim json As Newtonsoft.Json.Linq.JToken
+        Using reader As New Newtonsoft.Json.JsonTextReader(New StringReader(IO.File.ReadAllText(fullPath))) With {.DateParseHandling = Newtonsoft.Json.DateParseHandling.None}
+            json = Newtonsoft.Json.Linq.JToken.ReadFrom(reader)
+        End Using
+        edit(json)
+        IO.File.WriteAllText(fullPath, json.ToString())
+    End Sub
+
     Public Function Current(ByVal view As TALMEBEX.Food.FoodPackage.FoodPackageView) As TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities.cParticipantRX
         Return CType(ShellHarness.Member(view, "CurrentParticipantRX"), TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities.cParticipantRX)
     End Function
