@@ -243,6 +243,16 @@ Public Class DocumentationTests
             ClickCell(foods, "colMedDocID", 1)
             Assert.True(foods.BeginEdit(True))
             Assert.Equal({"", "1"}, CType(foods.EditingControl, ComboBox).Items.Cast(Of cMedicalDocumentation)().Select(Function(d) d.DisplayMedDocNr))
+            Assert.True(foods.EndEdit())
+            ' Once another row's Doc ID is set, opening a row's editor shows its own value, and leaving it keeps it.
+            Dim doc As Guid = CurrentRx(shell).cMedicalDocumentationList.Last().ID
+            ScreenActions.Enter(foods, "colMedDocID", 0, doc)
+            Dim blank As Object = foods.Rows(1).Cells("colMedDocID").Value
+            ClickCell(foods, "colMedDocID", 1)
+            Assert.True(foods.BeginEdit(True))
+            Assert.Equal(Guid.Empty, CType(foods.EditingControl, ComboBox).SelectedValue)
+            Assert.True(foods.EndEdit())
+            Assert.Equal({doc, blank}, {foods.Rows(0).Cells("colMedDocID").Value, foods.Rows(1).Cells("colMedDocID").Value})
             Assert.DoesNotContain("Medical Documentation is required.", shell.Form.Messages.Items.Cast(Of String)())
         End Using
     End Sub

@@ -224,7 +224,8 @@ Namespace TALMEBEX.Infrastructure.Control
 
         ''' <summary>
         ''' The ValueMember of the item chosen in the editor is stored; the cell offers its column's
-        ''' current list (Mono's column gives a new list to its template cell only).
+        ''' current list (Mono's column gives a new list to its template cell only), and its editor
+        ''' opens on the cell's own value (Mono's follows the list's position, shared by the column).
         ''' </summary>
         Private Class ComboBoxValueCell
             Inherits DataGridViewComboBoxCell
@@ -238,6 +239,12 @@ Namespace TALMEBEX.Infrastructure.Control
                     MyBase.DataSource = value
                 End Set
             End Property
+
+            Public Overrides Sub InitializeEditingControl(ByVal rowIndex As Integer, ByVal initialFormattedValue As Object, ByVal dataGridViewCellStyle As DataGridViewCellStyle)
+                MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
+                Dim editor As ComboBox = TryCast(DataGridView.EditingControl, ComboBox)
+                If editor IsNot Nothing AndAlso DataSource IsNot Nothing AndAlso Not String.IsNullOrEmpty(ValueMember) Then editor.SelectedValue = GetValue(rowIndex)
+            End Sub
 
             Public Overrides Function ParseFormattedValue(ByVal formattedValue As Object, ByVal cellStyle As DataGridViewCellStyle, ByVal formattedValueTypeConverter As TypeConverter, ByVal valueTypeConverter As TypeConverter) As Object
                 Dim editor As ComboBox = TryCast(DataGridView?.EditingControl, ComboBox)
