@@ -344,6 +344,9 @@ Partial Public Class FoodPackageView
 
         'bind the WIC Formula Level label with the applicable level on the list...this should not alter the binding current position
         Me.lblWICFormulaLevel.DataBindings("Text").ReadValue()
+        ' the package's creator and last updater, which a save records
+        Me.lblCreatedUserName.DataBindings("Text").ReadValue()
+        Me.lblUpdatedUserName.DataBindings("Text").ReadValue()
 
         'reset the current row back to the first row
         If bsParticipant.Count > 0 Then

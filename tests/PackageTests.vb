@@ -273,6 +273,7 @@ Public Class PackageTests
             shell.Answering(DialogResult.OK, Sub() shell.Form.Fire(CommandNames.Save))
             Assert.Equal("Saved", shell.Form.StatusLabel.Text)
             Assert.False(Current(view).isChanged)
+            Assert.Equal({"Ana Perez", "Ana Perez"}, {Ctl(Of Label)(view, "lblCreatedUserName").Text, Ctl(Of Label)(view, "lblUpdatedUserName").Text})
             Using form As New Global.Shell.ShellForm
                 Dim reopened As cParticipantRX = Current(Reopen(shell, form, Sofia))
                 Assert.Equal(added.ID, reopened.ID)
@@ -280,6 +281,7 @@ Public Class PackageTests
                 Assert.Equal(added.Name, reopened.Name)
                 Assert.Equal(added.EffectiveBegDt, reopened.EffectiveBegDt)
                 Assert.Equal(added.cParticipantRxProdContainerList.Count, reopened.cParticipantRxProdContainerList.Count)
+                Assert.Equal({"90000000-0000-0000-0000-000000000001", "Ana Perez", "Ana Perez"}, {reopened.InsertStfpID.ToString(), reopened.CreatedUserName, reopened.UpdatedUserName})
                 Assert.DoesNotContain(old.ID, Packages(CType(form.MainWorkspace.ActiveSmartPart, FoodPackageView)).Cast(Of cParticipantRX)().Select(Function(r) r.ID))
             End Using
         End Using
@@ -331,6 +333,8 @@ Public Class PackageTests
             Assert.Equal("Infant 6-11 Standard", created.Name)
             Assert.Equal(Rows(created.RxFoodPackage).Count, created.cParticipantRxProdContainerList.Count)
             Assert.Equal(begin.AddDays(-1), CType(Packages(view)(0), cParticipantRX).EffectiveEndDt.Value.Date)
+            shell.Answering(DialogResult.OK, Sub() shell.Form.Fire(CommandNames.Save))
+            Assert.Equal({SystemStaff, "System", "Luis Gomez"}, {created.InsertStfpID.ToString(), created.CreatedUserName, created.UpdatedUserName})
         End Using
         Using shell As New ShellHarness(olderSofia)
             Assert.Equal(1, Packages(OpenOn(shell, Sofia)).Count)
@@ -415,14 +419,20 @@ Public Class PackageTests
 
     <Fact>
     Public Sub SavedPackagesReadBackWithTablesAndDocuments()
-        Using shell As New ShellHarness()
+        Using shell As New ShellHarness(AddressOf NonAdmin)
             Dim view As FoodPackageView = OpenOn(shell, Sofia)
+            Dim source As cParticipantRX = Current(view)
             Click(shell, view, "btnCopy", onView:=True)
             Dim copy As cParticipantRX = Current(view)
             shell.Answering(DialogResult.OK, Sub() shell.Form.Fire(CommandNames.Save))
             Assert.Empty(Data(shell).CurrentParticipant.cParticipantRXDeletedList)
+            ' The copy is Luis's; the source he ended keeps its creator; Maria's untouched package keeps its names.
+            Dim untouched As cParticipantRX = Data(shell).BenefitFamily.AllParticipants(Maria).cParticipantRXList.First()
+            Assert.Equal({"Luis Gomez", "Luis Gomez", "Ana Perez", "Luis Gomez", "Ana Perez", "Ana Perez"},
+                         {copy.CreatedUserName, copy.UpdatedUserName, source.CreatedUserName, source.UpdatedUserName, untouched.CreatedUserName, untouched.UpdatedUserName})
             Using form As New Global.Shell.ShellForm
                 Dim reopened As cParticipantRX = Packages(Reopen(shell, form, Sofia)).Cast(Of cParticipantRX)().Single(Function(r) r.ID = copy.ID)
+                Assert.Equal({"90000000-0000-0000-0000-000000000002", "Luis Gomez", "Luis Gomez"}, {reopened.InsertStfpID.ToString(), reopened.CreatedUserName, reopened.UpdatedUserName})
                 Dim table As DataTable = reopened.RxFoodPackage.Tables(0)
                 Assert.Equal({GetType(Guid), GetType(Decimal), GetType(Boolean)}, {"CategoryID", "F1", "CVV"}.Select(Function(c) table.Columns(c).DataType))
                 Assert.NotEmpty(table.Columns("Total").Expression)

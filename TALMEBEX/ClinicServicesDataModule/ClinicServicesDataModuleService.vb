@@ -9,7 +9,9 @@ Imports TALMEBEX.CodeController.Interface.Services
 Imports TALMEBEX.FoodRuleController.Interface.BusinessEntities
 Imports TALMEBEX.FoodRuleController.Interface.Services
 Imports TALMEBEX.Infrastructure.Interface.BusinessEntities
+Imports TALMEBEX.LoginController.Interface.Services
 Imports TALMEBEX.SystemParameterController.Interface.Services
+Imports TALMEBEX.UserController.Interface.Services
 
 Namespace TALMEBEX.ClinicServicesDataModule
 
@@ -45,6 +47,10 @@ Namespace TALMEBEX.ClinicServicesDataModule
         Private ReadOnly _foodRuleService As IFoodRuleService
         Private ReadOnly _codeService As ICodeService
         Private ReadOnly _systemParameterService As ISystemParameterService
+        Private ReadOnly _loginService As ILoginService
+        Private ReadOnly _userService As IUserService
+        ''' <summary>The packages NewSystemPackage made; they keep the System staff member as creator.</summary>
+        Private ReadOnly _systemPackages As New HashSet(Of cParticipantRX)
         Private _benefitFamily As cBenefitFamily
         Private _currentParticipant As cParticipant
         Private _currentParticipantRx As cParticipantRX
@@ -57,13 +63,16 @@ Namespace TALMEBEX.ClinicServicesDataModule
         ''' <summary>
         ''' Reads dataFolder\Family.json. The food rules are attached to every package; the code
         ''' service gives the breastfeeding level texts (table 34); the system parameters give the
-        ''' issuance cycle and whether formula FIs may be mixed.
+        ''' issuance cycle and whether formula FIs may be mixed; the signed-in staff member and the
+        ''' staff names are recorded on the packages that are saved.
         ''' </summary>
-        Public Sub New(ByVal dataFolder As String, ByVal foodRuleService As IFoodRuleService, ByVal codeService As ICodeService, ByVal systemParameterService As ISystemParameterService)
+        Public Sub New(ByVal dataFolder As String, ByVal foodRuleService As IFoodRuleService, ByVal codeService As ICodeService, ByVal systemParameterService As ISystemParameterService, ByVal loginService As ILoginService, ByVal userService As IUserService)
             _familyPath = Path.Combine(dataFolder, FamilyFile)
             _foodRuleService = foodRuleService
             _codeService = codeService
             _systemParameterService = systemParameterService
+            _loginService = loginService
+            _userService = userService
             RefreshFamily()
         End Sub
 
@@ -299,9 +308,19 @@ Namespace TALMEBEX.ClinicServicesDataModule
 
         ''' <summary>
         ''' Writes the whole family to the data file; the packages then count as saved (no longer
-        ''' new or changed, deleted rows and records dropped).
+        ''' new or changed, deleted rows and records dropped). A new package gets its creator (the
+        ''' signed-in staff member unless the system made it), and a new or changed one the
+        ''' signed-in staff member as its last updater.
         ''' </summary>
         Public Function SaveBenefitFamily() As Boolean Implements IClinicServicesDataModuleService.SaveBenefitFamily
+            Dim staffID As Guid = _loginService.GetStfpID()
+            For Each rx As cParticipantRX In _benefitFamily.AllParticipants.SelectMany(Function(p) p.cParticipantRXList).Where(Function(r) r.isChanged)
+                If rx.isNew Then
+                    If Not _systemPackages.Contains(rx) Then rx.InsertStfpID = staffID
+                    rx.CreatedUserName = _userService.GetStaffPerson(rx.InsertStfpID)?.Name
+                End If
+                rx.UpdatedUserName = _userService.GetStaffPerson(staffID)?.Name
+            Next
             File.WriteAllText(_familyPath, JsonConvert.SerializeObject(_benefitFamily, _settings))
             For Each participant As cParticipant In _benefitFamily.AllParticipants
                 participant.cParticipantRXDeletedList.Clear()
@@ -404,6 +423,7 @@ Namespace TALMEBEX.ClinicServicesDataModule
             Dim rx As New cParticipantRX(participant.ID) With {.FoodRuleService = _foodRuleService, .PPro_ID = profile.ID, .EffectiveBegDt = New DateTimeOffset(begin),
                                                                .InsertStfpID = SystemStaffID, .SRx_ID = Guid.NewGuid, .SRX2_ID = Guid.NewGuid, .SRx1_ID = Guid.NewGuid}
             rx.EffectiveBegDtAsSaved = rx.EffectiveBegDt
+            _systemPackages.Add(rx)
             Dim model As cModelForProfile = _foodRuleService.GetModelRxsForProfile(profile.ID, begin, False).FirstOrDefault(Function(m) m.DefaultModelIn)
             If model Is Nothing Then
                 rx.CreateRXFoodPackageDataSets(Nothing)

@@ -4,6 +4,8 @@ Namespace TALMEBEX.UserController.Interface.BusinessEntities
     ''' A staff member (user) of the program.
     ''' </summary>
     Public Class cStaffPerson
+        Public Property ID As Guid
+        Public Property Name As String
     End Class
 
 End Namespace
