@@ -525,9 +525,9 @@ Partial Public Class FPDocumentationPopup
             ' records branch runs whenever no error code was reported.
             If importRecordFlag = serviceResponse.Item1.Equals(CByte(16)) Then
                 Dim data As DataTable = Nothing
-                ' An empty MedicalDocRecords array has no values and shows the no-record message
-                ' instead of opening the display popup.
-                If jsonObj("MedicalDocRecords").HasValues Then
+                ' A missing or empty MedicalDocRecords array shows the no-record message instead
+                ' of opening the display popup.
+                If jsonObj("MedicalDocRecords")?.HasValues Then
                     Dim jsonArray As JArray = jsonObj("MedicalDocRecords")
                     If jsonArray IsNot Nothing Then
                         data = JsonConvert.DeserializeObject(Of DataTable)(jsonArray.ToString())

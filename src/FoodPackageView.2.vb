@@ -524,7 +524,7 @@ Partial Public Class FoodPackageView
             Me.btnAddFood.Enabled = (Not _readOnly AndAlso _
                                      (_presenter.AddRowsValid Or FoodRowCount() <= 0) _
                                      AndAlso _canEdit AndAlso _
-                                     (_canDelete) AndAlso _
+                                     (_canAdd) AndAlso _
                                      _pkgSize = 3 AndAlso _
                                      CurrentParticipantRX.EditableIn AndAlso _
                                      Not CurrentParticipantRX.DuplicateIn)

@@ -419,6 +419,7 @@ Partial Public Class FoodPackageView
             CurrentParticipantRX.EffectiveBegDtAsSaved = CurrentParticipantRX.EffectiveBegDt
         End If
         _presenter.AdjustDates()
+        If CurrentParticipantRX Is Nothing Then Exit Sub
 
         Dim pproID As System.Nullable(Of Guid) = _presenter.GetParticipantProfileID(CurrentParticipantRX)
 

@@ -190,6 +190,7 @@ Partial Public Class FoodPackageView
                     Else
                         If CType(CurrentFoodItem.Item("MedDocId"), System.Guid) <> System.Guid.Empty Then
                             Dim newPRCI As cParticipantRXProdContainer = New cParticipantRXProdContainer(CurrentParticipantRX.ID, CType(CurrentFoodItem.Item("ItemID"), Guid))
+                            newPRCI.ContainerDuplicationNr = CLng(CurrentFoodItem.Item("ContainerDuplicationNr"))
                             newPRCI.DirectShipIn = CBool(CurrentFoodItem.Item("Direct"))
                             newPRCI.OddEvenCd = CStr(CurrentFoodItem.Item("Month"))
                             newPRCI.MedDoc_ID = CType(CurrentFoodItem.Item("MedDocID"), Guid)
@@ -212,6 +213,7 @@ Partial Public Class FoodPackageView
                     ' Likewise, a container is created only when Direct is turned on.
                     If CType(CurrentFoodItem.Item("Direct"), Boolean) = True Then
                         Dim newPRCI As cParticipantRXProdContainer = New cParticipantRXProdContainer(CurrentParticipantRX.ID, CType(CurrentFoodItem.Item("ItemID"), Guid))
+                        newPRCI.ContainerDuplicationNr = CLng(CurrentFoodItem.Item("ContainerDuplicationNr"))
                         newPRCI.DirectShipIn = CBool(CurrentFoodItem.Item("Direct"))
                         newPRCI.OddEvenCd = CStr(CurrentFoodItem.Item("Month"))
                         newPRCI.MedDoc_ID = CType(CurrentFoodItem.Item("MedDocID"), Guid)

@@ -58,7 +58,7 @@ Partial Public Class FoodPackageView
 
         Dim intFoodItemColumnCount As Integer = 0
         For Each col As DataGridViewColumn In Me.grdFoodPackage.Columns
-            If Me.grdFoodPackage.CurrentCell.ColumnIndex > -1 AndAlso Me.grdFoodPackage.Columns(Me.grdFoodPackage.CurrentCell.ColumnIndex).Name.Substring(0, 1) = "F" Then
+            If Me.grdFoodPackage.CurrentCell.ColumnIndex > -1 AndAlso col.Name.Substring(0, 1) = "F" Then
                 intFoodItemColumnCount += 1
             End If
         Next

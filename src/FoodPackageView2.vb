@@ -221,7 +221,7 @@ Partial Public Class FoodPackageView
     ''' <summary>
     ''' The prorated check runs only once BindData has finished and only when proration is "NO"
     ''' (trailing blanks ignored). Every prescription is parsed when flagged, not just the current
-    ''' one.
+    ''' one. Returns True when a flagged prescription was parsed.
     ''' </summary>
     Public Function IsRxDatasetChanged() As Boolean Implements IFoodPackageView.IsRxDatasetChanged
 
@@ -254,6 +254,7 @@ Partial Public Class FoodPackageView
                                 originalRxName = pRx.Name
                             End If
                             _presenter.ParseRxDataset(pRx, pRx.RxFoodPackage, originalRxName, False)
+                            IsRxDatasetChanged = True
                             ' Only the schema flag is reset here; DataSetChanged stays set.
                             If pRx.isRxSchemaChanged Then
                                 pRx.isRxSchemaChanged = False

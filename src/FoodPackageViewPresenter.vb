@@ -1039,7 +1039,7 @@ Public Class FoodPackageViewPresenter
     Public Function ModelRXActiveList(ByVal PartProfileID As Guid) As ClientList(Of cModelForProfile)
         Dim allList As New ClientList(Of cModelForProfile)
         Dim rList As New ClientList(Of cModelForProfile)
-        allList = _foodRuleService.GetModelRxsForProfile(PartProfileID, View.CurrentParticipantRX.EffectiveBegDtToUse.Date, True)
+        allList = _foodRuleService.GetModelRxsForProfile(PartProfileID, If(View.CurrentParticipantRX Is Nothing, Date.Today, View.CurrentParticipantRX.EffectiveBegDtToUse.Date), True)
         If Not allList Is Nothing AndAlso allList.Count > 1 Then
             Dim itemAttachModelIncluded = allList.Item(0)
             allList.RemoveAt(0)
@@ -1439,7 +1439,7 @@ Public Class FoodPackageViewPresenter
 
 
         'Validate FullFormula package and Returned Formula package
-        If checkGlobal AndAlso Not _datamodule.CurrentParticipant Is Nothing Then
+        If checkGlobal AndAlso Not _datamodule.CurrentParticipant Is Nothing AndAlso Not participantRX Is Nothing Then
             Dim NewFirstStartDate As Date = Date.MinValue
             Dim NewFirstEndDate As Date = Date.MinValue
             _datamodule.DetermineIssuanceDates(participantRX.EffectiveBegDt.DateTime, NewFirstStartDate, NewFirstEndDate)

@@ -44,7 +44,7 @@ Public Class ModuleController
     Public Sub OnShowPaperOnlyFoodPackage(sender As Object, e As EventArgs)
         ' Create a New Window to show in.
         Try
-            ' Any failure opening the view goes only to the console and does not reach the event
+            ' A failure opening the view is written to the console and passed on to the event
             ' publisher.
             Dim view As Object = ShowViewInWorkspace(Of FoodPackageView)("MainWorkspace")
             ' Removing the view from SmartParts means this work item no longer holds it once
@@ -52,13 +52,14 @@ Public Class ModuleController
             WorkItem.SmartParts.Remove(view)
         Catch ex As Exception
             Console.WriteLine(ex.Message.ToString)
+            Throw
         End Try
 
     End Sub
 
     ''' <summary>
-    ''' Opens the same view type as the paper-only handler, but without its Try, so exceptions reach
-    ''' the event broker.
+    ''' Opens the same view type as the paper-only handler, without its console line; exceptions
+    ''' reach the event broker.
     ''' </summary>
     <EventSubscription("nodeClinicServicesFoodsEBTOnlyFoodPackage", Thread:=ThreadOption.UserInterface)>
     Public Sub OnShowEBTOnlyFoodPackage(sender As Object, e As EventArgs)

@@ -289,6 +289,29 @@ Public Class FoodRowTests
     End Sub
 
     <Fact>
+    Public Sub ARowWithoutAContainerGetsOneUnderItsOwnRowNumber()
+        Using shell As ShellHarness = Start(Sub(data)
+                                                For Each name As String In {"RxFoodPackage", "TwoThirdRxFoodPackage", "OneThirdRxFoodPackage"}
+                                                    Dim rows As JArray = CType(Rx(data, 1, 0)(name)("Rows"), JArray)
+                                                    For Each month As String In {"EVEN", "ODD"}
+                                                        Dim food As JObject = CType(rows(0).DeepClone(), JObject)
+                                                        food("Month") = month
+                                                        food("MedDocID") = Guid.Empty
+                                                        food("ContainerDuplicationNr") = rows.Count
+                                                        rows.Add(food)
+                                                    Next
+                                                Next
+                                            End Sub)
+            Dim view As FoodPackageView = Edit(shell, 1)
+            Dim rx As cParticipantRX = Current(view)
+            Enter(Grid(view), "colDirect", 1, True)
+            Enter(Grid(view), "colMedDocID", 2, rx.cMedicalDocumentationList(0).ID)
+            Assert.Equal({"ALL 0 False", "EVEN 1 True", "ODD 2 False"}, rx.cParticipantRxProdContainerList.Select(Function(c) c.OddEvenCd & " " & c.ContainerDuplicationNr & " " & c.DirectShipIn))
+            Assert.Equal(rx.cMedicalDocumentationList(0).ID, rx.cParticipantRxProdContainerList(2).MedDoc_ID)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CashValueVoucherIsOneUnitAloneInTheFirstFI()
         Using shell As ShellHarness = Start(Nothing)
             Dim view As FoodPackageView = Edit(shell)

@@ -22,15 +22,16 @@ Namespace TALMEBEX.HIEController
 
         ''' <summary>
         ''' {"ErrorCode", "Message", "MedicalDocRecords"} of the person the demographics describe;
-        ''' an unknown person gives ErrorCode 0 and no records.
+        ''' an unknown person, or one kept without records, gives ErrorCode 0 and no MedicalDocRecords.
         ''' </summary>
         Public Function GetParticipantData(ByVal participantDemographicsXml As String) As String Implements IHIEService.GetParticipantData
             Dim person As XElement = XElement.Parse(participantDemographicsXml)
             Dim entry As JObject = _entries.OfType(Of JObject)().FirstOrDefault(
                 Function(e) {"FirstName", "LastName", "BirthDate"}.All(Function(key) String.Equals(e.Value(Of String)(key), person.Element(key)?.Value, StringComparison.OrdinalIgnoreCase)))
-            Return New JObject(New JProperty("ErrorCode", If(entry?("ErrorCode"), New JValue(0))),
-                               New JProperty("Message", If(entry?("Message"), New JValue(String.Empty))),
-                               New JProperty("MedicalDocRecords", If(entry?("MedicalDocRecords"), New JArray()))).ToString()
+            Dim answer As New JObject(New JProperty("ErrorCode", If(entry?("ErrorCode"), New JValue(0))),
+                                      New JProperty("Message", If(entry?("Message"), New JValue(String.Empty))))
+            If entry?("MedicalDocRecords") IsNot Nothing Then answer.Add("MedicalDocRecords", entry("MedicalDocRecords"))
+            Return answer.ToString()
         End Function
 
     End Class
