@@ -414,12 +414,12 @@ Public Class FoodPackageViewPresenter
     Public ReadOnly Property DescriptionActiveList(ByVal foodCategoryID As Guid, ByVal effectiveBegDt As DateTime, ByVal Datechanged As Boolean) As ClientList(Of cProdContainerReadOnly)
         Get
             Dim cList As New ClientList(Of cProdContainerReadOnly)
-            Dim conList = From prod As cProdContainerReadOnly In AllActiveDescriptionList(effectiveBegDt, False) Where prod.FoodCategoryID = foodCategoryID
+            Dim conList = From container As cProdContainerReadOnly In AllActiveDescriptionList(effectiveBegDt, False) Where container.FoodCategoryID = foodCategoryID
             If Not conList Is Nothing AndAlso conList.Count > 0 Then
                 If EBTMode Then
-                    conList = conList.OrderBy(Function(prod) prod.SubcategoryNumberAndName)
+                    conList = conList.OrderBy(Function(container) container.SubcategoryNumberAndName)
                 Else
-                    conList = conList.OrderBy(Function(prod) prod.FIDc)
+                    conList = conList.OrderBy(Function(container) container.FIDc)
                 End If
                 cList.AddRange(conList)
                 Dim df As New cProdContainerReadOnly
@@ -641,9 +641,7 @@ Public Class FoodPackageViewPresenter
     ''' </summary>
     Public ReadOnly Property CurrentUserID() As Guid
         Get
-            Dim stfpID As Guid = Guid.Empty
-            stfpID = _loginService.GetStfpID()
-            Return stfpID
+            Return _loginService.GetStfpID()
         End Get
     End Property
 
@@ -794,7 +792,7 @@ Public Class FoodPackageViewPresenter
         ' we want to display the IsCashValueVoucher for the first available active category from the returned sorted food Category list.
         FoodItemCVV = False
         Dim FC As cFoodCategoryReadOnly = Nothing
-        FC = CType(FoodCategoryActiveList(EffectiveBegDt, False), ClientList(Of cFoodCategoryReadOnly)).Where(Function(foodItem) foodItem.ID = CategoryID).FirstOrDefault()
+        FC = CType(FoodCategoryActiveList(EffectiveBegDt, False), ClientList(Of cFoodCategoryReadOnly)).Where(Function(category) category.ID = CategoryID).FirstOrDefault()
         If Not FC Is Nothing Then
             Return (FC.CashValueVoucherIn.HasValue AndAlso FC.CashValueVoucherIn.Value)
         End If
@@ -959,8 +957,8 @@ Public Class FoodPackageViewPresenter
         Dim currentPart As cParticipant = _datamodule.CurrentParticipant
         Dim ptype As String = String.Empty
         _datamodule.DetermineIssuanceDates(RX.EffectiveBegDt.DateTime, sdate, edate)
-        Dim EndOfFIDate = sdate
-        Dim bdate As Date = EndOfFIDate
+        Dim bfLevelDate = sdate
+        Dim bdate As Date = bfLevelDate
         ' Uses the participant type as of the period end, or the current type when none is
         ' recorded for then.
         Dim bfType As cParticipantType = currentPart.GetLatestParticipantType(edate)
@@ -970,8 +968,8 @@ Public Class FoodPackageViewPresenter
         ptype = bfType.ParticipantTypeCD.Trim
         ' A type recorded after the period starts moves the breastfeeding-level date to the
         ' recording date.
-        If bfType.RecordedDt.Date > EndOfFIDate.Date Then
-            EndOfFIDate = bfType.RecordedDt.DateTime
+        If bfType.RecordedDt.Date > bfLevelDate.Date Then
+            bfLevelDate = bfType.RecordedDt.DateTime
         End If
         If ptype.Equals("I") OrElse ptype.Equals("C") Then
             If _datamodule.CurrentParticipant.BirthDtDate.HasValue Then
@@ -981,7 +979,7 @@ Public Class FoodPackageViewPresenter
                 ' level is then taken as of today.
                 If ageInternal < 0 Then
                     ageInternal = 0
-                    EndOfFIDate = Date.Today
+                    bfLevelDate = Date.Today
                 End If
                 ' The age stays Nothing above 255 months, the Byte range, or when no birth
                 ' date is recorded. An infant aged 12 months or more is looked up as "C".
@@ -996,7 +994,7 @@ Public Class FoodPackageViewPresenter
         Dim bflevel As String = String.Empty
         ' No breastfeeding level is used for type "C".
         If Not ptype.Trim = "C" Then
-            bflevel = _datamodule.CurrentParticipant.GetBFLevel(EndOfFIDate, sdate, edate)
+            bflevel = _datamodule.CurrentParticipant.GetBFLevel(bfLevelDate, sdate, edate)
         End If
         Dim multicheck As Boolean = False
         ' Multiples affect only types "B" and "P".
@@ -1022,9 +1020,6 @@ Public Class FoodPackageViewPresenter
     End Function
 
     Public Function ModelRXList(ByVal PartProfileID As Guid) As ClientList(Of cModelForProfile)
-        ModelRXList = New ClientList(Of cModelForProfile)
-
-        Dim rList As New ClientList(Of cModelForProfile)
         ModelRXList = _foodRuleService.GetModelRxsForProfile(PartProfileID, False, True)
         ' The first entry stays on top and the rest are sorted by DisplaySeqNr. A list with
         ' one entry is left as it is.
@@ -1037,7 +1032,7 @@ Public Class FoodPackageViewPresenter
     End Function
 
     Public Function ModelRXActiveList(ByVal PartProfileID As Guid) As ClientList(Of cModelForProfile)
-        Dim allList As New ClientList(Of cModelForProfile)
+        Dim allList As ClientList(Of cModelForProfile)
         Dim rList As New ClientList(Of cModelForProfile)
         allList = _foodRuleService.GetModelRxsForProfile(PartProfileID, If(View.CurrentParticipantRX Is Nothing, Date.Today, View.CurrentParticipantRX.EffectiveBegDtToUse.Date), True)
         If Not allList Is Nothing AndAlso allList.Count > 1 Then
@@ -1189,7 +1184,7 @@ Public Class FoodPackageViewPresenter
     ''' </summary>
     Friend Sub DateChanged(ByVal EffectiveBegDate As Date)
         Dim CatList As ClientList(Of cFoodCategoryReadOnly) = FoodCategoryActiveList(EffectiveBegDate, True)
-        Dim CodeList = AllActiveDescriptionList(EffectiveBegDate, True)
+        Dim containerList = AllActiveDescriptionList(EffectiveBegDate, True)
     End Sub
 #End Region
 
@@ -1262,9 +1257,9 @@ Public Class FoodPackageViewPresenter
             Else
                 ' The package may not begin before the date computed from the participant's
                 ' age and breastfeeding level. 4829 is raised when it does.
-                Dim FirstAvaionfoodBenefitFoDate = ExclBFFirstAvailableFoodDate(_datamodule.CurrentParticipant, True) 'food date for first or complete with exclusive benefit fails
-                If FirstAvaionfoodBenefitFoDate.HasValue Then
-                    If participantRX.EffectiveBegDt.Date < FirstAvaionfoodBenefitFoDate.Value.Date Then
+                Dim firstAvailableFoodDate = ExclBFFirstAvailableFoodDate(_datamodule.CurrentParticipant, True) 'food date for first or complete with exclusive benefit fails
+                If firstAvailableFoodDate.HasValue Then
+                    If participantRX.EffectiveBegDt.Date < firstAvailableFoodDate.Value.Date Then
                         _screenValid = False
                         _addRowsValid = False
                         Dim fieldnames1 As New List(Of String)
@@ -1595,13 +1590,13 @@ Public Class FoodPackageViewPresenter
             End If
         Else
 
-            Dim CheckContainerCount As Integer = 0
+            Dim fiColumnCount As Integer = 0
             If Not foodItem Is Nothing Then
                 For Each column As DataColumn In foodItem.Row.Table.Columns
                     If column.ColumnName.Substring(0, 1) = "F" Then
 
                         If IsNumeric(column.ColumnName.Substring(1, 1)) Then
-                            CheckContainerCount = CheckContainerCount + 1
+                            fiColumnCount = fiColumnCount + 1
                             'only checking the qty column(s)
                             If Not p Is Nothing Then  'if they pass a product make sure all the values are >= to the minimum qty
                                 If Not DBNull.Value.Equals(foodItem(column.ColumnName)) Then
@@ -1639,7 +1634,7 @@ Public Class FoodPackageViewPresenter
 
             ' Compares the number of FI columns, those named F followed by a digit, with the
             ' per-month FI limit.
-            If CheckContainerCount > MaxFIPerMonth Then
+            If fiColumnCount > MaxFIPerMonth Then
                 _childValid = False
                 Dim fieldnames2 As New List(Of String)
                 tempResults.AddResult(New WICValidationResult(fieldnames2, "31012", Me, "Food Package"))
@@ -1700,7 +1695,7 @@ Public Class FoodPackageViewPresenter
                     For Each columnx As DataColumn In tbl.Columns
                         If columnx.ColumnName.Substring(0, 1) = "F" Then
                             If IsNumeric(columnx.ColumnName.Substring(1, 1)) Then
-                                CheckContainerCount = CheckContainerCount + 1
+                                fiColumnCount = fiColumnCount + 1
                             End If
                         End If
                     Next
@@ -1724,7 +1719,7 @@ Public Class FoodPackageViewPresenter
                                 ' Only the first direct-ship row with a positive quantity sets
                                 ' firstCol. Later direct-ship rows are measured against that
                                 ' column.
-                                While i < CheckContainerCount + 1 AndAlso firstCol = 0  'get the first non-zero direct ship column value
+                                While i < fiColumnCount + 1 AndAlso firstCol = 0  'get the first non-zero direct ship column value
                                     If Not DBNull.Value.Equals(r("F" & i.ToString)) Then
                                         ' Convert.ToInt16 rounds a fractional value to the
                                         ' nearest whole number, with 0.5 going to 0, so such a
@@ -1746,7 +1741,7 @@ Public Class FoodPackageViewPresenter
                             ' Cash-value voucher rows are left out here. Their column order is
                             ' checked in the CVV block below.
                             If Not r("Direct") AndAlso Not r("CVV") Then
-                                For i As Integer = 1 To CheckContainerCount 'get the first non-zero non-direct ship food column (may be AIF)
+                                For i As Integer = 1 To fiColumnCount 'get the first non-zero non-direct ship food column (may be AIF)
                                     If Not DBNull.Value.Equals(r("F" & i.ToString)) Then
                                         If Convert.ToInt16(r("F" & i.ToString)) > 0 Then
                                             ' Keeps the lowest column over all regular rows,
@@ -1766,7 +1761,7 @@ Public Class FoodPackageViewPresenter
                     If firstCol > 0 Then
                         Dim dsWithDirect As Boolean = False
                         Dim badDirectRow As Boolean = False
-                        Dim foundFig As Boolean = False
+                        Dim foundFlag As Boolean = False
                         For Each r As DataRow In tbl.Rows
                             If r.RowState <> DataRowState.Deleted Then
                                 If r("Direct") = True Then
@@ -1786,7 +1781,7 @@ Public Class FoodPackageViewPresenter
 
                                         ' Any positive quantity outside firstCol on a
                                         ' direct-ship row is also a 10407.
-                                        For i As Integer = 1 To CheckContainerCount 'any other non-zero column on a direct ship row
+                                        For i As Integer = 1 To fiColumnCount 'any other non-zero column on a direct ship row
 
                                             If Not DBNull.Value.Equals(r("F" & i.ToString)) Then
                                                 If Convert.ToInt16(r("F" & i.ToString)) > 0 Then
@@ -1804,16 +1799,16 @@ Public Class FoodPackageViewPresenter
                                 Else 'not a direct item
                                     If Not DBNull.Value.Equals(r("F" & firstCol.ToString)) Then
                                         If Convert.ToInt16(r("F" & firstCol.ToString)) > 0 Then
-                                            ' foundFig limits this to a single 10408, however
+                                            ' foundFlag limits this to a single 10408, however
                                             ' many regular rows use the column.
-                                            If foundFig = False Then
+                                            If foundFlag = False Then
                                                 _screenValid = False
                                                 _packageValid = False
                                                 'case 10408: Incorrect sequencing of direct ship item on Row xx
                                                 Dim fieldnames1 As New List(Of String)
                                                 fieldnames1.Add(firstCol.ToString)
                                                 tempResults.AddResult(New WICValidationResult(fieldnames1, "10408", Me, "Food Package"))
-                                                foundFig = True
+                                                foundFlag = True
                                             End If
                                         End If
                                     End If
@@ -1863,9 +1858,9 @@ Public Class FoodPackageViewPresenter
                     Dim badRow1 As Boolean = False
                     Dim badRow2 As Boolean = False
 
-                    ' Fi runs from 1 to CheckContainerCount, the number of F-plus-digit
+                    ' Fi runs from 1 to fiColumnCount, the number of F-plus-digit
                     ' columns in the package table.
-                    While Fi < CheckContainerCount + 1
+                    While Fi < fiColumnCount + 1
 
                         If foodItem IsNot Nothing AndAlso foodItem("CVV") = True Then
                             If Not DBNull.Value.Equals(foodItem("F" & Fi.ToString)) Then
@@ -1888,14 +1883,14 @@ Public Class FoodPackageViewPresenter
                         End If
 
                         Dim countFI_CVV As Integer = 0
-                        Dim HasMoreThanTwoCVV As Boolean = False
+                        Dim hasCvvInColumn As Boolean = False
                         For Each r As DataRow In tbl.Rows
                             If r.RowState <> DataRowState.Deleted Then
                                 ' Any non-null value counts here, a stored 0 included. A row
                                 ' holding 0 in a CVV's column still trips 10409.
                                 If Not DBNull.Value.Equals(r("F" & Fi.ToString)) Then
                                     If r("CVV") = True Then
-                                        HasMoreThanTwoCVV = True
+                                        hasCvvInColumn = True
                                         If (foodItem Is Nothing OrElse Not foodItem("CVV") = True) AndAlso Convert.ToInt16(r("F" & Fi.ToString)) > 0 Then
                                             rowColCvv = Fi
                                         End If
@@ -1913,7 +1908,7 @@ Public Class FoodPackageViewPresenter
 
                         ' Example: a CVV in F2 and another row with any value in F2 give
                         ' countFI_CVV 2, which raises 10409.
-                        If countFI_CVV > 1 And HasMoreThanTwoCVV And Not badRow1 Then
+                        If countFI_CVV > 1 And hasCvvInColumn And Not badRow1 Then
                             'case 10409: Participants can only receive one CVV per package. Verify that you are not assigning another Cash 
                             'Value Voucher (CVV) to this package.
                             _screenValid = False
@@ -1965,18 +1960,17 @@ Public Class FoodPackageViewPresenter
         ' are matched by position. Without proration only the full package counts (4836). When
         ' proration is on but the row counts differ, neither check runs.
         If Not participantRX Is Nothing Then
-            Dim val As Boolean = (AllowProration IsNot Nothing AndAlso AllowProration.TrimEnd = "YES")
-            If val Then
+            If AllowProration IsNot Nothing AndAlso AllowProration.TrimEnd = "YES" Then
                 If participantRX.RxFoodPackage.Tables(0).Rows.Count = participantRX.TwoThirdRxFoodPackage.Tables(0).Rows.Count AndAlso participantRX.RxFoodPackage.Tables(0).Rows.Count = participantRX.OneThirdRxFoodPackage.Tables(0).Rows.Count Then
                     For rowIndex As Integer = 0 To participantRX.RxFoodPackage.Tables(0).Rows.Count - 1
                         Dim FullPackageRow As DataRow = participantRX.RxFoodPackage.Tables(0).Rows(rowIndex)
-                        Dim halfPackageRow As DataRow = participantRX.TwoThirdRxFoodPackage.Tables(0).Rows(rowIndex)
+                        Dim twoThirdPackageRow As DataRow = participantRX.TwoThirdRxFoodPackage.Tables(0).Rows(rowIndex)
                         Dim thirdPackageRow As DataRow = participantRX.OneThirdRxFoodPackage.Tables(0).Rows(rowIndex)
 
                         If FullPackageRow.RowState <> DataRowState.Deleted AndAlso Not (FullPackageRow("ItemDescription") = String.Empty) Then
                             If EBTMode Then
                                 'for EBT, if an itemdescription is keyed in and qty is empty (DBNull.Value), and categoryID, test for 2/3, 1/3 too
-                                If (DBNull.Value.Equals(FullPackageRow("F1")) OrElse FullPackageRow("F1") = 0) And (DBNull.Value.Equals(halfPackageRow("F1")) OrElse halfPackageRow("F1") = 0) And ((DBNull.Value.Equals(thirdPackageRow("F1"))) OrElse thirdPackageRow("F1") = 0) Then 'last week added =0 check
+                                If (DBNull.Value.Equals(FullPackageRow("F1")) OrElse FullPackageRow("F1") = 0) And (DBNull.Value.Equals(twoThirdPackageRow("F1")) OrElse twoThirdPackageRow("F1") = 0) And ((DBNull.Value.Equals(thirdPackageRow("F1"))) OrElse thirdPackageRow("F1") = 0) Then 'last week added =0 check
                                     _screenValid = False
                                     _addRowsValid = False
                                     Dim fieldnames2 As New List(Of String)
@@ -1984,7 +1978,7 @@ Public Class FoodPackageViewPresenter
                                     tempResults.AddResult(New WICValidationResult(fieldnames2, "4828", Me, "Food Package"))
                                 End If
                             Else
-                                If (DBNull.Value.Equals(FullPackageRow("Total")) OrElse FullPackageRow("Total") = 0) And (DBNull.Value.Equals(halfPackageRow("Total")) OrElse halfPackageRow("Total") = 0) And ((DBNull.Value.Equals(thirdPackageRow("Total"))) OrElse thirdPackageRow("Total") = 0) Then ' last week added =0 check
+                                If (DBNull.Value.Equals(FullPackageRow("Total")) OrElse FullPackageRow("Total") = 0) And (DBNull.Value.Equals(twoThirdPackageRow("Total")) OrElse twoThirdPackageRow("Total") = 0) And ((DBNull.Value.Equals(thirdPackageRow("Total"))) OrElse thirdPackageRow("Total") = 0) Then ' last week added =0 check
                                     _screenValid = False
                                     _addRowsValid = False
                                     Dim fieldnames2 As New List(Of String)
@@ -2031,7 +2025,7 @@ Public Class FoodPackageViewPresenter
                 If Not participantRX Is Nothing AndAlso participantRX.TwoThirdRxFoodPackage.Tables(0).Rows.Count > 0 Then
                     'Dont put any 2/3rd validation on zero-row datatable
 
-                    Dim isFirstRow As Boolean = True
+                    Dim isFirstColumn As Boolean = True
                     ' Skipped while the 2/3 view itself is shown, when proration is off, or
                     ' when the 2/3 table has no rows.
                     Dim cvvExist As Boolean = False
@@ -2050,9 +2044,9 @@ Public Class FoodPackageViewPresenter
                                     If View.NewRowTracker(count1) Is Nothing OrElse View.NewRowTracker(count1) = False Then
                                         newRow = False
                                     End If
-                                    ' isFirstRow is True only during the first quantity
+                                    ' isFirstColumn is True only during the first quantity
                                     ' column, so cvvExist is decided in that pass alone.
-                                    If isFirstRow And participantRX.TwoThirdRxFoodPackage.Tables(0).Rows(count1)("CVV") = True Then
+                                    If isFirstColumn And participantRX.TwoThirdRxFoodPackage.Tables(0).Rows(count1)("CVV") = True Then
                                         'If an Food Item is a CVV on the two-third package, then the Package style must specify 1/3 and 2/3
                                         'Case 10418. UI:  Incorrect number of columns issued on the 2/3 package. Verify that you 
                                         ' have issued a CVV or Direct Shipment in the previous columns before updating this item.
@@ -2079,7 +2073,7 @@ Public Class FoodPackageViewPresenter
                                     fieldnames1.Add("In the 2/3 view, " & "FI" & col.ColumnName.Substring(1, col.ColumnName.Length - 1))
                                 End If
                                 tempResults.AddResult(New WICValidationResult(fieldnames1, "10405", Me, "Food Package"))
-                            ElseIf Not EBTMode And cvvExist And colSum > 1 And isFirstRow Then
+                            ElseIf Not EBTMode And cvvExist And colSum > 1 And isFirstColumn Then
                                 _screenValid = False
                                 _addRowsValid = False
                                 'case 4831: (including prorations) Updates to the X package have not been validated. Cancel the screen 
@@ -2088,7 +2082,7 @@ Public Class FoodPackageViewPresenter
                                 fieldnames1.Add("2/3")
                                 tempResults.AddResult(New WICValidationResult(fieldnames1, "4831", Me, "Food Package"))
                             End If
-                            isFirstRow = False
+                            isFirstColumn = False
                         End If
                     Next col
                 End If
@@ -2102,7 +2096,7 @@ Public Class FoodPackageViewPresenter
                 If Not participantRX Is Nothing AndAlso participantRX.OneThirdRxFoodPackage.Tables(0).Rows.Count > 0 Then
                     'Dont put any 1/3 validation on zero-row datatable
 
-                    Dim isFirstRow As Boolean = True
+                    Dim isFirstColumn As Boolean = True
                     ' Same rules as the 2/3 block above, applied to the 1/3 table and skipped
                     ' while the 1/3 view is shown.
                     Dim cvvExist As Boolean = False
@@ -2118,7 +2112,7 @@ Public Class FoodPackageViewPresenter
                                     If View.NewRowTracker(count1) Is Nothing OrElse View.NewRowTracker(count1) = False Then
                                         newRow = False
                                     End If
-                                    If isFirstRow And participantRX.OneThirdRxFoodPackage.Tables(0).Rows(count1)("CVV") = True Then
+                                    If isFirstColumn And participantRX.OneThirdRxFoodPackage.Tables(0).Rows(count1)("CVV") = True Then
                                         'If an Food Item is a CVV on the one-third package, then the Package style must specify 1/3 and 2/3
                                         cvvExist = True
                                     End If
@@ -2141,7 +2135,7 @@ Public Class FoodPackageViewPresenter
                                     fieldnames1.Add("In the 1/3 view, " & "FI" & col.ColumnName.Substring(1, col.ColumnName.Length - 1))
                                 End If
                                 tempResults.AddResult(New WICValidationResult(fieldnames1, "10405", Me, "Food Package"))
-                            ElseIf Not EBTMode And cvvExist And colSum > 1 And isFirstRow Then
+                            ElseIf Not EBTMode And cvvExist And colSum > 1 And isFirstColumn Then
                                 _screenValid = False
                                 _addRowsValid = False
                                 'case 4831: (including prorations) Updates to the X package have not been validated. Cancel the screen 
@@ -2150,7 +2144,7 @@ Public Class FoodPackageViewPresenter
                                 fieldnames1.Add("1/3")
                                 tempResults.AddResult(New WICValidationResult(fieldnames1, "4831", Me, "Food Package"))
                             End If
-                            isFirstRow = False
+                            isFirstColumn = False
                         End If
                     Next col
                 End If
@@ -2186,8 +2180,8 @@ Public Class FoodPackageViewPresenter
         If View.RowCountChanged Then
             SyncFoodDatasets = True
             Dim dsFull As DataSet = partRX.RxFoodPackage
-            Dim dsP2 As DataSet = partRX.TwoThirdRxFoodPackage
-            Dim dsP3 As DataSet = partRX.OneThirdRxFoodPackage
+            Dim dsTwoThirds As DataSet = partRX.TwoThirdRxFoodPackage
+            Dim dsOneThird As DataSet = partRX.OneThirdRxFoodPackage
 
             Dim modelName As String = String.Empty
             Dim prorateOnly As Boolean = True
@@ -2196,8 +2190,8 @@ Public Class FoodPackageViewPresenter
             If _allowProrateAll Then
                 ParseRxDataset(partRX, dsFull, modelName, prorateOnly)
             Else
-                AdjustDatasetByRow(dsFull, dsP2, 2)
-                AdjustDatasetByRow(dsFull, dsP3, 1)
+                AdjustDatasetByRow(dsFull, dsTwoThirds, 2)
+                AdjustDatasetByRow(dsFull, dsOneThird, 1)
             End If
 
             _allowProrateAll = False
@@ -2235,10 +2229,10 @@ Public Class FoodPackageViewPresenter
                 End If
 
                 'populate prorationitem object
-                Dim proorationIndex As Integer = 0
+                Dim prorationIndex As Integer = 0
 
                 'Fi2 here, instead of a fi column we need to populate the itemid column[12]
-                proorationIndex = modelItem.PopulateProrationFoodItem(itemID, qTotal, qUse, isDirect)
+                prorationIndex = modelItem.PopulateProrationFoodItem(itemID, qTotal, qUse, isDirect)
                 Dim maxPopulatedFIColumn As Short = -1
                 ' FI columns start at index 14. Example: a table with 17 columns has three, F1
                 ' to F3 at indexes 14 to 16.
@@ -2250,7 +2244,7 @@ Public Class FoodPackageViewPresenter
                             maxPopulatedFIColumn = fiIndex - 1
                         End If
                     End If
-                    modelItem.FoodItems(proorationIndex).PopulateProrationFoodItemFI(fiIndex, qty)
+                    modelItem.FoodItems(prorationIndex).PopulateProrationFoodItemFI(fiIndex, qty)
                 Next
 
 
@@ -2271,8 +2265,8 @@ Public Class FoodPackageViewPresenter
                 End If
 
                 modelItem.ProrateSingleRow(mixCheck)
-                Dim maxFidd As Integer
-                proorationIndex = 0
+                Dim maxFiNumber As Integer
+                prorationIndex = 0
 
                 'recreate the quantity column in prorate dataset
                 dsProrate.Tables(0).Columns(5).Expression = Nothing
@@ -2280,24 +2274,24 @@ Public Class FoodPackageViewPresenter
                 ' here so the prorated total can be stored in it.
                 dsProrate.Tables(0).Columns(5).ReadOnly = False
 
-                qTotal = modelItem.FoodItems(proorationIndex).TotalQtyOut
+                qTotal = modelItem.FoodItems(prorationIndex).TotalQtyOut
 
                 prorNewRow(5) = qTotal
 
 
                 For fiIndex As Integer = 1 To dsFull.Tables(0).Columns.Count - 13 - 1
-                    Dim qty As Decimal = modelItem.FoodItems(proorationIndex).FisForItem(fiIndex - 1)._qtyOut
+                    Dim qty As Decimal = modelItem.FoodItems(prorationIndex).FisForItem(fiIndex - 1)._qtyOut
                     ' When the prorated result needs more FI columns than dsProrate has,
                     ' Decimal columns are appended. They are added only for positive
                     ' quantities and numbered on from the last existing column.
                     If 14 + fiIndex - 1 >= dsProrate.Tables(0).Columns.Count Then
                         If qty > 0 Then
-                            maxFidd += 1
-                            dsProrate.Tables(0).Columns.Add("F" & maxFidd, GetType(Decimal))
-                            prorNewRow(14 + maxFidd - 1) = qty
+                            maxFiNumber += 1
+                            dsProrate.Tables(0).Columns.Add("F" & maxFiNumber, GetType(Decimal))
+                            prorNewRow(14 + maxFiNumber - 1) = qty
                         End If
                     Else
-                        maxFidd = fiIndex
+                        maxFiNumber = fiIndex
                         ' A zero or negative prorated quantity is stored as DBNull, so that FI
                         ' shows empty.
                         If qty <= 0 Then
@@ -2308,23 +2302,23 @@ Public Class FoodPackageViewPresenter
                     End If
                 Next
 
-                Dim tables As Integer = dsProrate.Tables(0).Columns.Count
-                Dim tSum As String = String.Empty
+                Dim columnCount As Integer = dsProrate.Tables(0).Columns.Count
+                Dim totalExpression As String = String.Empty
                 ' Renames columns 14 onward to F1, F2, ... and rebuilds Total from them.
                 ' Example: three FI columns give "ISNULL(F1, 0) + ISNULL(F2, 0) + ISNULL(F3,
                 ' 0)", so an empty FI adds 0 instead of making Total null.
-                For k As Integer = 14 To tables - 1
+                For k As Integer = 14 To columnCount - 1
                     Dim fiName As String = "F" & k - 13
                     dsProrate.Tables(0).Columns(k).Caption = fiName
                     dsProrate.Tables(0).Columns(k).ColumnName = fiName
 
-                    If tSum.Equals(String.Empty) Then
-                        tSum = "ISNULL(" & fiName & ", 0)"
+                    If totalExpression.Equals(String.Empty) Then
+                        totalExpression = "ISNULL(" & fiName & ", 0)"
                     Else
-                        tSum = tSum & " + ISNULL(" & fiName & ", 0)"
+                        totalExpression = totalExpression & " + ISNULL(" & fiName & ", 0)"
                     End If
                 Next
-                dsProrate.Tables(0).Columns("Total").Expression = tSum
+                dsProrate.Tables(0).Columns("Total").Expression = totalExpression
 
             End If
         Next rowIndex
@@ -2443,7 +2437,7 @@ Public Class FoodPackageViewPresenter
         CompareParticipantRXOnlyEditable = False
         Dim newParticipant As New cParticipant
         Dim oldParticipant As cParticipant
-        Dim newRX, oldRX As New cParticipantRX
+        Dim newRX, liveRX As New cParticipantRX
         If Not OriginalPartPartRX Is Nothing Then
             For Each oldParticipant In OriginalPartPartRX
                 Dim map As New Hashtable
@@ -2455,59 +2449,59 @@ Public Class FoodPackageViewPresenter
                         For Each rx As cParticipantRX In oldParticipant.cParticipantRXList
                             Dim rx_map As New Hashtable
                             rx_map.Add("ID", rx.ID)
-                            ' Here oldRX comes from the live family and rx from the
+                            ' Here liveRX comes from the live family and rx from the
                             ' OriginalPartPartRX snapshot.
-                            oldRX = newParticipant.cParticipantRXList.FindFirstInTheList(rx_map)
+                            liveRX = newParticipant.cParticipantRXList.FindFirstInTheList(rx_map)
 
                             ' A changed package starts with AutoEditIn True. Any difference
                             ' below turns it False: dataset contents or schema, begin date,
                             ' verification, comment, self-report detail or flag, special diet,
                             ' lock, or name.
-                            If Not oldRX Is Nothing AndAlso rx.ID = oldRX.ID AndAlso rx.Part_ID = oldRX.Part_ID AndAlso oldRX.isChanged Then
+                            If Not liveRX Is Nothing AndAlso rx.ID = liveRX.ID AndAlso rx.Part_ID = liveRX.Part_ID AndAlso liveRX.isChanged Then
                                 'This rx record has a change and is the correct package rec to save
                                 'ideally we should check all the ListOfValues that are saved
-                                oldRX.AutoEditIn = True
-                                If oldRX.DataSetChanged Or oldRX.isRxSchemaChanged Then
+                                liveRX.AutoEditIn = True
+                                If liveRX.DataSetChanged Or liveRX.isRxSchemaChanged Then
                                     'if their DataSets are unequal or either is different in format from the other
-                                    oldRX.AutoEditIn = False
+                                    liveRX.AutoEditIn = False
                                 End If
-                                If Not IsNothing(oldRX.EffectiveBegDt) Then
+                                If Not IsNothing(liveRX.EffectiveBegDt) Then
                                     If Not IsNothing(rx.EffectiveBegDt) Then
-                                        If Not oldRX.EffectiveBegDt.Date.Equals(rx.EffectiveBegDt.Date) Then
-                                            oldRX.AutoEditIn = False
+                                        If Not liveRX.EffectiveBegDt.Date.Equals(rx.EffectiveBegDt.Date) Then
+                                            liveRX.AutoEditIn = False
                                         End If
                                     End If
                                 End If
 
-                                If Not oldRX.VerifiedIn.Equals(rx.VerifiedIn) Then
-                                    oldRX.AutoEditIn = False
+                                If Not liveRX.VerifiedIn.Equals(rx.VerifiedIn) Then
+                                    liveRX.AutoEditIn = False
                                 End If
                                 ' Comments are compared trimmed. Both Nothing counts as equal;
                                 ' only one Nothing counts as a change.
-                                If Not oldRX.Comment Is Nothing AndAlso Not rx.Comment Is Nothing AndAlso Not oldRX.Comment.Trim.Equals(rx.Comment.Trim) Then
-                                    oldRX.AutoEditIn = False
-                                ElseIf oldRX.Comment Is Nothing AndAlso Not rx.Comment Is Nothing OrElse Not oldRX.Comment Is Nothing AndAlso rx.Comment Is Nothing Then
-                                    oldRX.AutoEditIn = False
+                                If Not liveRX.Comment Is Nothing AndAlso Not rx.Comment Is Nothing AndAlso Not liveRX.Comment.Trim.Equals(rx.Comment.Trim) Then
+                                    liveRX.AutoEditIn = False
+                                ElseIf liveRX.Comment Is Nothing AndAlso Not rx.Comment Is Nothing OrElse Not liveRX.Comment Is Nothing AndAlso rx.Comment Is Nothing Then
+                                    liveRX.AutoEditIn = False
                                 End If
-                                If Not oldRX.SelfReportingDetail Is Nothing AndAlso Not rx.SelfReportingDetail Is Nothing AndAlso Not oldRX.SelfReportingDetail.Trim.Equals(rx.SelfReportingDetail.Trim) Then
-                                    oldRX.AutoEditIn = False
-                                ElseIf oldRX.SelfReportingDetail Is Nothing AndAlso Not rx.SelfReportingDetail Is Nothing OrElse Not oldRX.SelfReportingDetail Is Nothing AndAlso rx.SelfReportingDetail Is Nothing Then
-                                    oldRX.AutoEditIn = False
-                                End If
-
-                                If Not oldRX.SpecialDietIn.Equals(rx.SpecialDietIn) Then
-                                    oldRX.AutoEditIn = False
+                                If Not liveRX.SelfReportingDetail Is Nothing AndAlso Not rx.SelfReportingDetail Is Nothing AndAlso Not liveRX.SelfReportingDetail.Trim.Equals(rx.SelfReportingDetail.Trim) Then
+                                    liveRX.AutoEditIn = False
+                                ElseIf liveRX.SelfReportingDetail Is Nothing AndAlso Not rx.SelfReportingDetail Is Nothing OrElse Not liveRX.SelfReportingDetail Is Nothing AndAlso rx.SelfReportingDetail Is Nothing Then
+                                    liveRX.AutoEditIn = False
                                 End If
 
-                                If Not oldRX.LockUseofPkgIn.Equals(rx.LockUseofPkgIn) Then
-                                    oldRX.AutoEditIn = False
+                                If Not liveRX.SpecialDietIn.Equals(rx.SpecialDietIn) Then
+                                    liveRX.AutoEditIn = False
                                 End If
 
-                                If Not oldRX.SelfReportingIn.Equals(rx.SelfReportingIn) Then
-                                    oldRX.AutoEditIn = False
+                                If Not liveRX.LockUseofPkgIn.Equals(rx.LockUseofPkgIn) Then
+                                    liveRX.AutoEditIn = False
                                 End If
-                                If Not oldRX.Name.Trim.Equals(rx.Name.Trim) Then
-                                    oldRX.AutoEditIn = False
+
+                                If Not liveRX.SelfReportingIn.Equals(rx.SelfReportingIn) Then
+                                    liveRX.AutoEditIn = False
+                                End If
+                                If Not liveRX.Name.Trim.Equals(rx.Name.Trim) Then
+                                    liveRX.AutoEditIn = False
                                 End If
 
                             End If
@@ -2652,30 +2646,30 @@ Public Class FoodPackageViewPresenter
                         For itemIndex As Integer = 0 To fiFoodItemList.Count - 1
 
                             'actual based on the EBT food item category and sub category
-                            Dim fiActualInShort As Double = 0
+                            Dim availableQty As Double = 0
                             ' Benefit item codes are the 2-digit category followed by the
                             ' 3-digit subcategory. Example: category 2 with subcategory 15
                             ' gives "02015".
-                            Dim issueSFI_FC As String = fiFoodItemList(itemIndex).CategoryNr.ToString("00") & fiFoodItemList(itemIndex).SubcategoryNr.ToString("000")
+                            Dim itemCode As String = fiFoodItemList(itemIndex).CategoryNr.ToString("00") & fiFoodItemList(itemIndex).SubcategoryNr.ToString("000")
                             For bnftIdx As Integer = 0 To _retCurrentMonthBene.ItemCode.Count - 1
-                                ' An item code with no match leaves fiActualInShort at 0,
+                                ' An item code with no match leaves availableQty at 0,
                                 ' which fails any item not allowed with an infant.
-                                If _retCurrentMonthBene.ItemCode.Item(bnftIdx) = issueSFI_FC Then
-                                    fiActualInShort = Double.Parse(_retCurrentMonthBene.AvailableUnits.Item(bnftIdx))
+                                If _retCurrentMonthBene.ItemCode.Item(bnftIdx) = itemCode Then
+                                    availableQty = Double.Parse(_retCurrentMonthBene.AvailableUnits.Item(bnftIdx))
                                     Exit For
                                 End If
                             Next
 
-                            If fiActualInShort > 0 Then
+                            If availableQty > 0 Then
                                 If EBTDeliveryMode = "Smart Card" Then
                                     ' Smart card units are in hundredths. Example: 250 becomes
                                     ' 2.5.
-                                    fiActualInShort = fiActualInShort / 100
+                                    availableQty = availableQty / 100
                                 End If
                             End If
 
                             'this food item is a non-formula and not allow access from for subsequent infant, verify ISSU qty <= actual qty
-                            If Not GetProductContainer(fiFoodItemList(itemIndex)).AllowWithInfantIn And (fiActualInShort = 0 OrElse fiFoodItemList(itemIndex).ItemQt > fiActualInShort) Then
+                            If Not GetProductContainer(fiFoodItemList(itemIndex)).AllowWithInfantIn And (availableQty = 0 OrElse fiFoodItemList(itemIndex).ItemQt > availableQty) Then
                                 'add error and amend food item qty/available message to the date table and return false
                                 success = False
                                 Dim AlertID As Guid = Guid.NewGuid
@@ -2685,13 +2679,13 @@ Public Class FoodPackageViewPresenter
 
                                 Dim msgObject As cErrorMessage = _errorMessageService.GetErrorMessage(4835)
 
-                                Dim oBjAlert As New Alert
-                                oBjAlert.Number = msgObject.PublicErrorCd.ToString
-                                oBjAlert.EntityId = AlertID
-                                oBjAlert.Title = "Food Package Verification Results"
+                                Dim objAlert As New Alert
+                                objAlert.Number = msgObject.PublicErrorCd.ToString
+                                objAlert.EntityId = AlertID
+                                objAlert.Title = "Food Package Verification Results"
 
-                                oBjAlert.Alert = msgObject.PublicErrorDc
-                                rMessages.Add(oBjAlert)
+                                objAlert.Alert = msgObject.PublicErrorDc
+                                rMessages.Add(objAlert)
                                 Exit For
                             End If
                         Next itemIndex
@@ -2724,7 +2718,7 @@ Public Class FoodPackageViewPresenter
     ''' </summary>
     Protected Function AddExtraMonth(ByVal part As cParticipant) As Boolean
         Dim result As List(Of cParticipantEBTIssuance)
-        Dim FDate As Object = True
+        Dim canAdd As Object = True
         Dim CurrentPeriodIssuanceDateValue As Object = CurrentPeriodIssuanceDate
         Dim prevIssuance = From issue As cParticipantEBTIssuance In part.cParticipantEBTIssuanceList _
                             Where Not issue.isNew _
@@ -2736,26 +2730,24 @@ Public Class FoodPackageViewPresenter
                                  Order By issue.FirstUseDtAsSaved.Value.Date
 
 
-        result = prevIssuanceSorted.
-                                Select(Function(issue) issue).
-                                ToList
+        result = prevIssuanceSorted.ToList
 
 
         If Not result Is Nothing Then
             If result.Count <= 0 Then
-                FDate = False
+                canAdd = False
             Else
                 Dim CurrentReadIssuance As cParticipantEBTIssuance = result.FirstOrDefault
                 ' The list is sorted by first-use date, so this is the earliest qualifying
                 ' issuance.
                 If CurrentReadIssuance IsNot Nothing AndAlso CurrentReadIssuance.CreateDtAsSaved.Value.Date.Equals(Date.Now.Date) Then
-                    FDate = False
+                    canAdd = False
                 End If
             End If
         End If
 
 
-        Return FDate
+        Return canAdd
     End Function
 
     Public ReadOnly Property CurrentPeriodIssuanceDate() As DateTime
@@ -2798,7 +2790,7 @@ Public Class FoodPackageViewPresenter
         ' The key is lowercased before the lookup and the value is compared
         ' case-insensitively. A missing or empty value means not calendar.
         If Not _sysParamsService Is Nothing AndAlso Not String.IsNullOrEmpty(_sysParamsService.GetSystemParameter("FI.FoodIssuanceCycle".ToLower()).CharacterValue) Then
-            isCalendarCycle = _sysParamsService.GetSystemParameter("FI.FoodIssuanceCycle".ToLower()).CharacterValue.ToLower().Equals("CALENDAR".ToLower().ToString())
+            isCalendarCycle = _sysParamsService.GetSystemParameter("FI.FoodIssuanceCycle".ToLower()).CharacterValue.ToLower().Equals("CALENDAR".ToLower())
         End If
         Return isCalendarCycle
     End Function
@@ -2850,15 +2842,15 @@ Public Class FoodPackageViewPresenter
     ''' no current income family. Returns Nothing when the family has no participants.
     ''' </summary>
     Public Function Availableparticipants()
-        Dim PI As ClientList(Of cParticipant) = Nothing
+        Dim allParticipants As ClientList(Of cParticipant) = Nothing
         Dim returnVal As ClientList(Of cParticipant) = Nothing
 
         If Not _datamodule Is Nothing AndAlso Not _datamodule.BenefitFamily Is Nothing AndAlso Not _datamodule.BenefitFamily.AllParticipants Is Nothing AndAlso _datamodule.BenefitFamily.AllParticipants.Count > 0 Then
 
-            PI = _datamodule.BenefitFamily.AllParticipants
-            returnVal = New ClientList(Of cParticipant)(PI)
+            allParticipants = _datamodule.BenefitFamily.AllParticipants
+            returnVal = New ClientList(Of cParticipant)(allParticipants)
 
-            For Each part As cParticipant In PI
+            For Each part As cParticipant In allParticipants
                 If Not part.CurrentParticipantIncFamily Is Nothing AndAlso Not CurrentIncomeFamily Is Nothing Then
                     If part.CurrentParticipantIncFamily.IncF_ID.Equals(CurrentIncomeFamily.ID) Then
                         Continue For
