@@ -67,8 +67,8 @@ Partial Public Class FoodPackageView
         End While
         patchDT.Columns("Total").Expression = totalExpr
 
-        Dim btnCol As DataGridViewTextBoxColumn = CType(_FIColumnMap("F" & oneBasedIdx.ToString), DataGridViewTextBoxColumn)
-        grdFoodPackage.Columns.Remove(btnCol)
+        Dim removedCol As DataGridViewTextBoxColumn = CType(_FIColumnMap("F" & oneBasedIdx.ToString), DataGridViewTextBoxColumn)
+        grdFoodPackage.Columns.Remove(removedCol)
         _onFIColumn = Nothing
 
         ' The count is taken before any key is removed. The renaming runs in ascending order,
@@ -213,17 +213,17 @@ Partial Public Class FoodPackageView
 #Region "Copy"
 
     Private Sub btnCopy_Click(sender As Object, e As EventArgs) Handles btnCopy.Click
-        Dim currentRX As New cParticipantRX
+        Dim copyRX As New cParticipantRX
 
         ' Keep the source prescription; CurrentParticipantRX changes to the copy once it is
         ' added and selected.
         _previousRx = CurrentParticipantRX
-        currentRX = CurrentParticipantRX.CloneMe
-        If currentRX IsNot Nothing Then
-            currentRX.ID = Guid.NewGuid
-            currentRX.EffectiveBegDt = DateTimeOffset.Now
-            With currentRX
-                .ShortDate = currentRX.EffectiveBegDt.Date
+        copyRX = CurrentParticipantRX.CloneMe
+        If copyRX IsNot Nothing Then
+            copyRX.ID = Guid.NewGuid
+            copyRX.EffectiveBegDt = DateTimeOffset.Now
+            With copyRX
+                .ShortDate = copyRX.EffectiveBegDt.Date
                 .InsertDt = Date.UtcNow
                 ' set the default value for editableIN property since the client is entering a new rx.
                 .EditableIn = True
@@ -245,20 +245,20 @@ Partial Public Class FoodPackageView
 
                 ' Only product-container medical documents carry over from the source. The
                 ' other documentation lists were emptied just above.
-                _presenter.CopyRXProdContainerMedDoc(currentRX, CurrentParticipantRX)
+                _presenter.CopyRXProdContainerMedDoc(copyRX, CurrentParticipantRX)
 
                 ' Unbind the grid before the new prescription becomes current, so it never
                 ' shows the source's items under the copy.
                 bsContent.SuspendBinding()
                 bsContent.DataSource = Nothing
                 bsContent.DataMember = "FoodItems"
-                currentRX.PPro_ID = _presenter.GetParticipantProfileID(currentRX)
+                copyRX.PPro_ID = _presenter.GetParticipantProfileID(copyRX)
 
                 'Assign the default description.
-                AssignBFLevelDescription(MyBase.CurrentParticipant, currentRX)
+                AssignBFLevelDescription(MyBase.CurrentParticipant, copyRX)
 
-                currentRX.VerifiedIn = False
-                bsParticipantRX.Add(currentRX)
+                copyRX.VerifiedIn = False
+                bsParticipantRX.Add(copyRX)
                 'Set the current rx to be the one is copied/added
                 bsParticipantRX.MoveLast()
                 ' A copy always starts on the full package, matching the RxFoodPackage bound
@@ -276,9 +276,9 @@ Partial Public Class FoodPackageView
                 NavigatorControl.CurrentlyEditing = True
 
                 'Load the model selector.
-                LoadModelFoodPackageSelector(currentRX)
+                LoadModelFoodPackageSelector(copyRX)
                 For Each model As cModelForProfile In cboModelFoodPackageSelector.Items
-                    If model.Name = currentRX.Name Then
+                    If model.Name = copyRX.Name Then
                         ' The flag marks this as a programmatic selection rather than a user's
                         ' choice.
                         _bLoadingSelector = True

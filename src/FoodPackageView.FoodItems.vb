@@ -113,7 +113,7 @@ Partial Public Class FoodPackageView
 
         If TypeOf Me.grdFoodPackage.EditingControl Is ComboBox Then
 
-            Dim txtbxEditing As ComboBox = CType(Me.grdFoodPackage.EditingControl, ComboBox)
+            Dim cboEditing As ComboBox = CType(Me.grdFoodPackage.EditingControl, ComboBox)
 
 
             Select Case Me.grdFoodPackage.CurrentCell.ColumnIndex
@@ -122,7 +122,7 @@ Partial Public Class FoodPackageView
 
                     ' The current selection is read before DataSource is replaced, because
                     ' rebinding the list resets the selection.
-                    Dim cat As cFoodCategoryReadOnly = CType(txtbxEditing.SelectedItem, cFoodCategoryReadOnly)
+                    Dim cat As cFoodCategoryReadOnly = CType(cboEditing.SelectedItem, cFoodCategoryReadOnly)
                     ' Active entries are listed as of the RX effective begin date, or as of
                     ' today when there is no RX.
                     Dim refDate As DateTime = Date.Today.Date
@@ -131,26 +131,26 @@ Partial Public Class FoodPackageView
                         refDate = Me.CurrentParticipantRX.EffectiveBegDt.Date
                     End If
 
-                    txtbxEditing.DataSource = Me._presenter.FoodCategoryActiveList(refDate, False)
+                    cboEditing.DataSource = Me._presenter.FoodCategoryActiveList(refDate, False)
 
 
                     Me._curFoodCategory = cat.ID
 
-                    If txtbxEditing.Items.Count > 0 Then
+                    If cboEditing.Items.Count > 0 Then
 
                         ' An entry with status "D" is not reselected; the first active entry
                         ' is shown in its place.
                         If cat.Status <> "D" Then
-                            txtbxEditing.SelectedItem = cat
+                            cboEditing.SelectedItem = cat
                         Else
-                            txtbxEditing.SelectedIndex = 0
+                            cboEditing.SelectedIndex = 0
                         End If
 
                     End If
 
 
                 Case Me.colItem.Index
-                    Dim item As cProdContainerReadOnly = CType(txtbxEditing.SelectedItem, cProdContainerReadOnly)
+                    Dim item As cProdContainerReadOnly = CType(cboEditing.SelectedItem, cProdContainerReadOnly)
                     Dim refDate As DateTime = Date.Today.Date
 
                     If Not Me.CurrentParticipantRX Is Nothing Then
@@ -158,27 +158,27 @@ Partial Public Class FoodPackageView
                     End If
 
                     ' Items are limited to the category already on the current row.
-                    txtbxEditing.DataSource = Me._presenter.DescriptionActiveList(Me.CurrentFoodItem.Item("CategoryID"), refDate, False)
+                    cboEditing.DataSource = Me._presenter.DescriptionActiveList(Me.CurrentFoodItem.Item("CategoryID"), refDate, False)
 
 
                     Me._curItem = item.ID
 
-                    If txtbxEditing.Items.Count > 0 Then
+                    If cboEditing.Items.Count > 0 Then
 
                         If item.Status <> "D" Then
-                            txtbxEditing.SelectedItem = item
+                            cboEditing.SelectedItem = item
                         Else
-                            txtbxEditing.SelectedIndex = 0
+                            cboEditing.SelectedIndex = 0
                         End If
 
                     End If
 
                 Case Me.colMonth.Index
                     ' The pre-edit value is kept for comparison once the edit ends.
-                    Me._curMonth = CStr(txtbxEditing.SelectedValue)
+                    Me._curMonth = CStr(cboEditing.SelectedValue)
 
                 Case Me.colMedDocID.Index
-                    Me._curDoc = CType(txtbxEditing.SelectedValue, Guid)
+                    Me._curDoc = CType(cboEditing.SelectedValue, Guid)
 
             End Select
         End If
@@ -332,12 +332,12 @@ Partial Public Class FoodPackageView
                         For Each drow In dFIs.Rows
                             ' This is the row's position in FoodItems. The write below changes
                             ' the RX copy, not the model's dataset.
-                            Dim mdlCount As Integer = dFIs.Rows.IndexOf(drow)
+                            Dim rowIndex As Integer = dFIs.Rows.IndexOf(drow)
                             Dim modelPC As New cParticipantRXProdContainer(Me.CurrentParticipantRX.ID, CType(drow("ItemID"), Guid))
                             modelPC.OddEvenCd = CStr(drow("Month"))
                             'SCR 55615 checking if a default 0 containerDuplicationNr is set 
-                            If mdlCount > 0 AndAlso drow("ContainerDuplicationNr") = 0 Then
-                                drow("ContainerDuplicationNr") = Convert.ToInt64(mdlCount)
+                            If rowIndex > 0 AndAlso drow("ContainerDuplicationNr") = 0 Then
+                                drow("ContainerDuplicationNr") = Convert.ToInt64(rowIndex)
                             End If
                             modelPC.ContainerDuplicationNr = CType(drow("ContainerDuplicationNr"), Long)
                             Me.CurrentParticipantRX.cParticipantRxProdContainerList.Add(modelPC)
@@ -415,8 +415,8 @@ Partial Public Class FoodPackageView
             ' The new row is built in copies of the three datasets, which then replace the RX
             ' datasets as a set.
             Dim ds As DataSet = CType(Me.bsContent.DataSource, DataSet).Copy
-            Dim twoThirdds As DataSet = CType(CurrentParticipantRX.TwoThirdRxFoodPackage.Copy, DataSet)
-            Dim oneThirdds As DataSet = CType(CurrentParticipantRX.OneThirdRxFoodPackage.Copy, DataSet)
+            Dim twoThirdds As DataSet = CurrentParticipantRX.TwoThirdRxFoodPackage.Copy
+            Dim oneThirdds As DataSet = CurrentParticipantRX.OneThirdRxFoodPackage.Copy
 
             Dim foodItems As DataTable = ds.Tables("FoodItems")
             Dim twoThirdsFoodItems As DataTable = twoThirdds.Tables("FoodItems")
@@ -514,7 +514,7 @@ Partial Public Class FoodPackageView
 
             ' The row index and count are read before the removal, because the row leaves the
             ' table once it is removed.
-            Dim s As Integer = Me.CurrentParticipantRX.RxFoodPackage.Tables(0).Rows.IndexOf(Me.CurrentFoodItem.Row)
+            Dim iRow As Integer = Me.CurrentParticipantRX.RxFoodPackage.Tables(0).Rows.IndexOf(Me.CurrentFoodItem.Row)
             Dim pCount As Integer = Me.CurrentParticipantRX.RxFoodPackage.Tables(0).Rows.Count
             ' This finds the container matching the row's ItemID, ContainerDuplicationNr and
             ' Month.
@@ -532,8 +532,8 @@ Partial Public Class FoodPackageView
 
             Me.bsContent.Remove(Me.CurrentFoodItem)
             'CR Tac #77015 -Remove the corresponding rows from the TwoThirdRxFoodPackage and OneThirdRxFoodPackage datasets.
-            Me.CurrentParticipantRX.TwoThirdRxFoodPackage.Tables(0).Rows(s).Delete()
-            Me.CurrentParticipantRX.OneThirdRxFoodPackage.Tables(0).Rows(s).Delete()
+            Me.CurrentParticipantRX.TwoThirdRxFoodPackage.Tables(0).Rows(iRow).Delete()
+            Me.CurrentParticipantRX.OneThirdRxFoodPackage.Tables(0).Rows(iRow).Delete()
             Me.grdFoodPackage.RowValid = True
 
             ' Rows.Count drops only when the removed row was added after the last
@@ -549,11 +549,11 @@ Partial Public Class FoodPackageView
                 While curRow >= 0
 
                     If Not Me._newRowTracker(curRow) Is Nothing AndAlso Me._newRowTracker(curRow) = True Then
-                        If curRow > s Then
+                        If curRow > iRow Then
                             If curRow > 0 Then
                                 shadowTracker.Add(curRow - 1, True)
                             End If
-                        ElseIf curRow < s Then
+                        ElseIf curRow < iRow Then
                             shadowTracker.Add(curRow, True)
                         End If
                     End If

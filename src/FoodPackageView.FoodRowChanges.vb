@@ -33,7 +33,7 @@ Partial Public Class FoodPackageView
             Not CurrentParticipantRX Is Nothing AndAlso
             Not CurrentFoodItem Is Nothing AndAlso
             Not _bLoadingGrid Then
-            Dim NewRow As Boolean = False
+            Dim bKeyChanged As Boolean = False
 
             '****************************************************************************************************************************************
             'get description from cProductContainerReadOnly list and
@@ -53,7 +53,7 @@ Partial Public Class FoodPackageView
                 ' removes that container instead of creating one.
                 _curItem = CurrentFoodItem.Item("ItemID")
                 _curDuplicationNr = CurrentFoodItem.Item("ContainerDuplicationNr")
-                CurrentFoodItem.Item("ItemID") = CType(Guid.Empty, Guid)
+                CurrentFoodItem.Item("ItemID") = Guid.Empty
                 CurrentFoodItem.Item("ItemDescription") = String.Empty
                 CurrentFoodItem.Item("Direct") = False
                 CurrentFoodItem.Item("CanDirect") = False
@@ -63,7 +63,7 @@ Partial Public Class FoodPackageView
                 CurrentFoodItem.Item("ContainerDuplicationNr") = CurrentParticipantRX.RxFoodPackage.Tables(0).Rows.IndexOf(CurrentFoodItem.Row)
                 UpdatePconID()
 
-                NewRow = True
+                bKeyChanged = True
 
             End If
 
@@ -101,8 +101,8 @@ Partial Public Class FoodPackageView
                                 ' Cache the decimal issuance code once per container ID;
                                 ' CellEndEdit formats quantities only for items found here.
                                 If _decimalTypeTracker.ContainsKey(oProdContRO.ID) = False Then
-                                    Dim oPROdT As cProductReadOnly = _presenter(oProdContRO.Prod_ID)
-                                    If Not oPROdT Is Nothing Then _decimalTypeTracker.Add(oProdContRO.ID, oPROdT.DecimalBasedIssuanceCd)
+                                    Dim oProdRO As cProductReadOnly = _presenter(oProdContRO.Prod_ID)
+                                    If Not oProdRO Is Nothing Then _decimalTypeTracker.Add(oProdContRO.ID, oProdRO.DecimalBasedIssuanceCd)
                                 End If
                                 CurrentFoodItem.Item("ItemID") = oProdContRO.ID
                                 _curItem = oProdContRO.ID
@@ -139,7 +139,7 @@ Partial Public Class FoodPackageView
                     UpdatePconID()
 
                 End If
-                NewRow = True
+                bKeyChanged = True
             End If
             '****************************************************************************************************************************************
 
@@ -174,7 +174,7 @@ Partial Public Class FoodPackageView
 
                     End If
                 End If
-                NewRow = True
+                bKeyChanged = True
             End If
             '****************************************************************************************************************************************
 
@@ -199,7 +199,7 @@ Partial Public Class FoodPackageView
                     End If
 
                 End If
-                NewRow = True
+                bKeyChanged = True
             End If
             '****************************************************************************************************************************************
 
@@ -221,7 +221,7 @@ Partial Public Class FoodPackageView
                     End If
                 End If
 
-                NewRow = True
+                bKeyChanged = True
             End If
 
             If _presenter.EBTMode Then
@@ -244,7 +244,7 @@ Partial Public Class FoodPackageView
 
             ' Any key change (category, item, month, document or Direct) rebuilds this row in both
             ' partial packages, so they stay in step with the full package.
-            If _pkgSize = 3 And NewRow Then
+            If _pkgSize = 3 And bKeyChanged Then
                 Dim iRow As Integer = CurrentParticipantRX.RxFoodPackage.Tables(0).Rows.IndexOf(CurrentFoodItem.Row)
 
                 _presenter.AdjustDatasetSingleRow(CurrentParticipantRX.RxFoodPackage,
@@ -354,21 +354,21 @@ Partial Public Class FoodPackageView
                 _bLoadingGrid = True
                 Select Case sDecimalType
                     Case "HALF", "TENS"
-                        Dim iReadValue As Decimal
-                        If Decimal.TryParse(CStr(CurrentFoodItem.Item("F1")), iReadValue) Then
-                            CurrentFoodItem.Item("F1") = iReadValue.ToString("##0.0")
+                        Dim dReadValue As Decimal
+                        If Decimal.TryParse(CStr(CurrentFoodItem.Item("F1")), dReadValue) Then
+                            CurrentFoodItem.Item("F1") = dReadValue.ToString("##0.0")
                         End If
 
                     Case "HUND", "QRTR"
-                        Dim iReadValue As Decimal
-                        If Decimal.TryParse(CStr(CurrentFoodItem.Item("F1")), iReadValue) Then
-                            CurrentFoodItem.Item("F1") = iReadValue.ToString("##0.00")
+                        Dim dReadValue As Decimal
+                        If Decimal.TryParse(CStr(CurrentFoodItem.Item("F1")), dReadValue) Then
+                            CurrentFoodItem.Item("F1") = dReadValue.ToString("##0.00")
                         End If
 
                     Case Else
-                        Dim iReadValue As Decimal
-                        If Decimal.TryParse(CStr(CurrentFoodItem.Item("F1")), iReadValue) Then
-                            CurrentFoodItem.Item("F1") = iReadValue.ToString("##0")
+                        Dim dReadValue As Decimal
+                        If Decimal.TryParse(CStr(CurrentFoodItem.Item("F1")), dReadValue) Then
+                            CurrentFoodItem.Item("F1") = dReadValue.ToString("##0")
                         End If
 
                 End Select

@@ -55,7 +55,7 @@ Partial Public Class FoodPackageView
             ' presenter drive this view, so the presenter must derive from Presenter(Of
             ' IFoodPackageView).
             _presenter = value
-            CType(_presenter, TALMEBEX.Infrastructure.Interface.Presenter(Of IFoodPackageView)).View = Me
+            _presenter.View = Me
         End Set
     End Property
 
@@ -172,16 +172,16 @@ Partial Public Class FoodPackageView
         If Not theDataset Is Nothing Then
             For Each col As DataColumn In theDataset.Tables(0).Columns
                 If col.ColumnName.Substring(0, 1) = "F" Then
-                    Dim pkgcode As Integer = 0
+                    Dim rowIndex As Integer = 0
                     Dim rowCount As Integer = 0
                     Dim packageTotal As Decimal = Decimal.Zero
-                    While pkgcode < theDataset.Tables(0).Rows.Count
+                    While rowIndex < theDataset.Tables(0).Rows.Count
                         ' Reading a field of a deleted DataRow throws, so deleted rows must be
                         ' skipped before the value is read.
-                        If theDataset.Tables(0).Rows(pkgcode).RowState <> DataRowState.Deleted Then
-                            If Not DBNull.Value.Equals(theDataset.Tables(0).Rows(pkgcode).Item(col.ColumnName)) Then
+                        If theDataset.Tables(0).Rows(rowIndex).RowState <> DataRowState.Deleted Then
+                            If Not DBNull.Value.Equals(theDataset.Tables(0).Rows(rowIndex).Item(col.ColumnName)) Then
 
-                                Dim amount As Decimal = theDataset.Tables(0).Rows(pkgcode).Item(col.ColumnName)
+                                Dim amount As Decimal = theDataset.Tables(0).Rows(rowIndex).Item(col.ColumnName)
 
                                 If amount > Decimal.Zero Then
                                     packageTotal = packageTotal + amount
@@ -189,7 +189,7 @@ Partial Public Class FoodPackageView
                                 End If
                             End If
                         End If
-                        pkgcode = pkgcode + 1
+                        rowIndex = rowIndex + 1
                     End While
                     ' Only positive amounts are counted, so both tests fail together. For example,
                     ' a column holding 2, DBNull and 0 gives a total of 2 over 1 row and passes. A
@@ -309,10 +309,10 @@ Partial Public Class FoodPackageView
                 dstbl = CType(bsContent.DataSource, DataSet).Tables("FoodItems")
                 SetUpGrid(dstbl)
 
-                If ((CType(CurrentParticipant, cParticipant)).cParticipantRXList).Count > 0 Then
+                If CurrentParticipant.cParticipantRXList.Count > 0 Then
                     ' The original contents are always taken from the first prescription in the
                     ' list, not from the current one.
-                    _presenter.OriginalFoodPackages = (CType(CurrentParticipant, cParticipant)).cParticipantRXList
+                    _presenter.OriginalFoodPackages = CurrentParticipant.cParticipantRXList
                     _presenter.OriginalFullContents = _presenter.OriginalFoodPackages(0).RxFoodPackage
                     _presenter.OriginalTwoThirdsContents = _presenter.OriginalFoodPackages(0).TwoThirdRxFoodPackage
                     _presenter.OriginalOneThirdContents = _presenter.OriginalFoodPackages(0).OneThirdRxFoodPackage

@@ -117,7 +117,7 @@ Partial Public Class FoodPackageView
             If drrow.RowState <> DataRowState.Deleted Then
                 bFound = True
                 For Each dcCompare As DataColumn In dt.Columns
-                    If dcCompare.ColumnName.ToString = "Direct" OrElse dcCompare.ColumnName.ToString = "MedDocID" OrElse dcCompare.ColumnName.ToString = "MedDocNbr" Then
+                    If dcCompare.ColumnName = "Direct" OrElse dcCompare.ColumnName = "MedDocID" OrElse dcCompare.ColumnName = "MedDocNbr" Then
                         ' Skipping the Direct column - as long as the correct combination is in the table, it is ok;
                         ' and, not checking Reference field - this is not validated against
                     ElseIf Not drrow(dcCompare.ColumnName).Equals(dr(dcCompare.ColumnName)) Then
@@ -134,14 +134,14 @@ Partial Public Class FoodPackageView
     Protected Overrides Sub SetSecurity()
         Dim rxSecurity As Infrastructure.Interface.IUnitAccess
 
-        Dim parentIn As Boolean = True
+        Dim editableIn As Boolean = True
         Dim duplicateIn As Boolean = False
 
         If _currentItem IsNot Nothing Then
             ' An existing package is checked against the rights that apply at its insert date, in
             ' local time.
             rxSecurity = _presenter.GetAccess("FD Food Package", _currentItem.InsertDt.ToLocalTime)
-            parentIn = _currentItem.EditableIn
+            editableIn = _currentItem.EditableIn
             duplicateIn = _currentItem.DuplicateIn
         Else
             rxSecurity = _presenter.GetAccess("FD Food Package")
@@ -156,8 +156,8 @@ Partial Public Class FoodPackageView
             _canAdd = rxSecurity.CanAdd AndAlso Not _presenter.Datamodule.ShowingOverAgeAndDeceased
             ' Editing needs the package to be editable and not a duplicate. Deleting allows
             ' duplicates. The over-age/deceased view blocks add, edit and delete alike.
-            _canEdit = rxSecurity.CanEdit AndAlso parentIn AndAlso Not duplicateIn AndAlso Not _presenter.Datamodule.ShowingOverAgeAndDeceased
-            _canDelete = rxSecurity.CanDelete AndAlso parentIn AndAlso Not _presenter.Datamodule.ShowingOverAgeAndDeceased
+            _canEdit = rxSecurity.CanEdit AndAlso editableIn AndAlso Not duplicateIn AndAlso Not _presenter.Datamodule.ShowingOverAgeAndDeceased
+            _canDelete = rxSecurity.CanDelete AndAlso editableIn AndAlso Not _presenter.Datamodule.ShowingOverAgeAndDeceased
         Else
             _canAdd = False
             _canEdit = False
@@ -349,7 +349,7 @@ Partial Public Class FoodPackageView
 
         MyBase.OnShown(e)
 
-        NavigatorControl.NavigatorAddIsEnabled = CBool(_presenter.AddEnabledForParticipantHeader())
+        NavigatorControl.NavigatorAddIsEnabled = _presenter.AddEnabledForParticipantHeader()
     End Sub
 
     Protected Overrides Sub OnAddNewItemClick()
@@ -374,7 +374,7 @@ Partial Public Class FoodPackageView
 
         If Not CurrentParticipantRX.isNew Then
             ' this will happen if a food package was corrupted and the food item assignments were lost
-            If Not CurrentParticipantRX.PPro_ID.HasValue OrElse CurrentParticipantRX.PPro_ID.Value = Guid.Empty OrElse CurrentParticipantRX.InsertStfpID.ToString = _pkgCreatorIsSystem Then
+            If Not CurrentParticipantRX.PPro_ID.HasValue OrElse CurrentParticipantRX.PPro_ID.Value = Guid.Empty OrElse CurrentParticipantRX.InsertStfpID.ToString = _systemStaffID Then
                 CurrentParticipantRX.isRxSchemaChanged = True
             End If
 
@@ -675,12 +675,12 @@ Partial Public Class FoodPackageView
         participantRX = _presenter.CreateParticipantRX(participant.ID)
 
         ' set starting date
-        Dim f = _presenter.ExclBFFirstAvailableFoodDate(participant, True)
+        Dim firstFoodDate = _presenter.ExclBFFirstAvailableFoodDate(participant, True)
 
         ' A future first-available date takes priority and triggers a warning. Otherwise Online
         ' mode starts at the last package's end date, and any other mode starts now.
-        If f.HasValue AndAlso f.Value.Date > Today.Date Then
-            participantRX.EffectiveBegDt = f.Value
+        If firstFoodDate.HasValue AndAlso firstFoodDate.Value.Date > Today.Date Then
+            participantRX.EffectiveBegDt = firstFoodDate.Value
             _presenter.WarnExclBF()
         Else
             ' coming back from tenatively issued subform -- need to set the date to where it left out and not based on last issued rx

@@ -65,7 +65,7 @@ Partial Public Class FoodPackageView
     ''' This is a String, not a Guid, so comparing it with a Guid value needs one side converted
     ''' first or the comparison fails.
     ''' </summary>
-    Private Const _pkgCreatorIsSystem As String = "00000000-0000-0000-0000-000000000001"
+    Private Const _systemStaffID As String = "00000000-0000-0000-0000-000000000001"
 
     Private _currentItem As cParticipantRX
 
