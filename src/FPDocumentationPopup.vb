@@ -369,15 +369,15 @@ Partial Public Class FPDocumentationPopup
         If _bBindData AndAlso _enableValidate Then
             If CurrentDocumentation IsNot Nothing Then
                 Dim isValid As Boolean
-                Dim msgMsg As Boolean = False
+                Dim docIdCleared As Boolean = False
 
                 ' Only an emptied Doc ID is handled here: clearing "3" sets DocumentationIDNr to 0
                 ' and revalidates; other text reaches DisplayMedDocNr through its binding.
                 If txtDocID.Text.Equals(String.Empty) Then
                     CurrentDocumentation.DocumentationIDNr = CByte(0)
-                    msgMsg = True
+                    docIdCleared = True
                 End If
-                If msgMsg Then
+                If docIdCleared Then
 
                     isValid = _presenter.Validate(CurrentDocumentation)
                     Me.FoodPackageDocNavigator.EnableNavigation = isValid

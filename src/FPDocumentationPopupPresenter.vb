@@ -150,7 +150,7 @@ End Property
 Public Sub DisplayStatus(ByVal statusMessage As String)
     ' DoEvents lets the status text repaint before a blocking call, such as the HIE request,
     ' starts.
-    WorkItem.EventTopics("StatusUpdate").Fire(Me, New EventArgs(Of String)(statusMessage), Nothing, PublicationScope.Global)
+    WorkItem.EventTopics(Constants.EventTopicNames.StatusUpdate).Fire(Me, New EventArgs(Of String)(statusMessage), Nothing, PublicationScope.Global)
     Application.DoEvents()
 End Sub
 
@@ -163,7 +163,6 @@ End Function
 Public Function Validate(ByVal medDoc As cMedicalDocumentation) As Boolean
     Dim valid As Boolean = True
     Dim errMsgService As IErrorMessageService = WorkItem.Services.Get(Of IErrorMessageService)(True)
-    Dim errorMessageHandler As New ClientList(Of cErrorMessage)
 
 
     ' If the property Is nothing then we run all of them
@@ -239,12 +238,12 @@ Public Overrides Sub OnViewReady()
     MyBase.OnViewReady()
     ' The popup is hosted in the "ModalWindows" workspace. Closing starts as allowed until
     ' Validate says otherwise.
-    _myWorkSpace = CType(WorkItem.Workspaces("ModalWindows"), Infrastructure.Library.UI.WindowWorkspace)
+    _myWorkSpace = CType(WorkItem.Workspaces(Constants.WorkspaceNames.ModalWindows), Infrastructure.Library.UI.WindowWorkspace)
     _myWorkSpace.CanClose = True
 
     ' Without a "ViewLevel" state entry, Permission keeps its current value, False unless set.
-    If WorkItem.State("ViewLevel") IsNot Nothing Then
-        Permission = CBool(WorkItem.State("ViewLevel"))
+    If WorkItem.State(Constants.WorkItemStateNames.ViewLevel) IsNot Nothing Then
+        Permission = CBool(WorkItem.State(Constants.WorkItemStateNames.ViewLevel))
     End If
 
     view.BindData()
@@ -321,7 +320,7 @@ Public Function GetMedicalDiagnosisCode(ByVal value As String) As String
     Return rtn
 End Function
 Public Function GetParticipantHIEData() As String
-    Dim HIEXml As String = String.Empty
+    Dim hieResponse As String = String.Empty
     ' Finally restores the mouse even when the demographics or HIE call throws. The exception
     ' still reaches the caller.
     Try
@@ -335,19 +334,17 @@ Public Function GetParticipantHIEData() As String
         If Not String.IsNullOrWhiteSpace(participantDemographicsXml) Then
             Dim zipCode As String = String.Empty
             Dim args As New EventArgs(Of Integer, String, String)(DataModuleService.BenefitFamily.FFFamilyID, participantDemographicsXml, zipCode)
-            HIEXml = _hieService.GetParticipantData(participantDemographicsXml)
+            hieResponse = _hieService.GetParticipantData(participantDemographicsXml)
         End If
     Finally
         UnLockMouse()
     End Try
-    Return HIEXml
+    Return hieResponse
 End Function
 Public Sub DisplayHIEData(ByVal type As Byte, ByVal data As DataTable, ByVal doc As cMedicalDocumentation)
     Dim DataModuleService As IClinicServicesDataModuleService = WorkItem.Services.Get(Of IClinicServicesDataModuleService)()
-    Dim iamp As cParticipant = DataModuleService.CurrentParticipant
     ' No real date is passed in, so "HIEDate" is always DateTime.MinValue's date.
     Dim dt As New DateTimeOffset(DateTime.MinValue)
-    Dim hieTypeID As Byte = type
     '===========
     If WorkItem.RootWorkItem.Items("HIEType") IsNot Nothing Then WorkItem.RootWorkItem.Items.Remove(WorkItem.RootWorkItem.Items("HIEType"))
     WorkItem.RootWorkItem.Items.Add(type, "HIEType")

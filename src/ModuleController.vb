@@ -40,18 +40,18 @@ Public Class ModuleController
 
 #Region "View Level"
 
-    <EventSubscription("nodeClinicServicesFoodsPaperOnlyFoodPackage", Thread:=ThreadOption.UserInterface)>
+    <EventSubscription(EventTopicNames.PaperOnlyFoodPackage, Thread:=ThreadOption.UserInterface)>
     Public Sub OnShowPaperOnlyFoodPackage(sender As Object, e As EventArgs)
         ' Create a New Window to show in.
         Try
             ' A failure opening the view is written to the console and passed on to the event
             ' publisher.
-            Dim view As Object = ShowViewInWorkspace(Of FoodPackageView)("MainWorkspace")
+            Dim view As Object = ShowViewInWorkspace(Of FoodPackageView)(WorkspaceNames.MainWorkspace)
             ' Removing the view from SmartParts means this work item no longer holds it once
             ' shown.
             WorkItem.SmartParts.Remove(view)
         Catch ex As Exception
-            Console.WriteLine(ex.Message.ToString)
+            Console.WriteLine(ex.Message)
             Throw
         End Try
 
@@ -61,10 +61,10 @@ Public Class ModuleController
     ''' Opens the same view type as the paper-only handler, without its console line; exceptions
     ''' reach the event broker.
     ''' </summary>
-    <EventSubscription("nodeClinicServicesFoodsEBTOnlyFoodPackage", Thread:=ThreadOption.UserInterface)>
+    <EventSubscription(EventTopicNames.EBTOnlyFoodPackage, Thread:=ThreadOption.UserInterface)>
     Public Sub OnShowEBTOnlyFoodPackage(sender As Object, e As EventArgs)
         ' Create a New Window to show in.
-        Dim view As Object = ShowViewInWorkspace(Of FoodPackageView)("MainWorkspace")
+        Dim view As Object = ShowViewInWorkspace(Of FoodPackageView)(WorkspaceNames.MainWorkspace)
         WorkItem.SmartParts.Remove(view)
     End Sub
 
@@ -77,10 +77,9 @@ Public Class ModuleController
             .Modal = True
 
         End With
-        ' Set before the popup is shown so the state holds this event's flag; the key matches
-        ' WorkItemStateNames.ViewLevel.
-        WorkItem.State("ViewLevel") = CType(e.Data, Boolean)
-        Dim view As Object = ShowViewInWorkspace(Of FPDocumentationPopup)(winoptions, "ModalWindows")
+        ' Set before the popup is shown so the state holds this event's flag.
+        WorkItem.State(WorkItemStateNames.ViewLevel) = e.Data
+        Dim view As Object = ShowViewInWorkspace(Of FPDocumentationPopup)(winoptions, WorkspaceNames.ModalWindows)
         WorkItem.SmartParts.Remove(view)
     End Sub
 
@@ -98,10 +97,10 @@ Public Class ModuleController
         ' We do this to cause the Login Control to be initialized
         ' (since it won't usually be instantiated normally, which
         ' causes the userNameTranslator to be added.
-        Dim _loginService = WorkItem.Services.Get(Of LoginController.Interface.Services.ILoginService)(True)
+        Dim loginService = WorkItem.Services.Get(Of LoginController.Interface.Services.ILoginService)(True)
         ' Results are discarded; these calls are made only to force the service into use.
-        _loginService.GetStfpID()
-        _loginService.GetSessionID()
+        loginService.GetStfpID()
+        loginService.GetSessionID()
         ' Get the Entity Translator Service.
         Dim translator = WorkItem.Services.Get(Of Infrastructure.Interface.Services.IEntityTranslatorService)(True)
 
