@@ -9,7 +9,7 @@ Imports TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities
 Imports TALMEBEX.ClinicServicesDataModule.Interface.Services
 
 ''' <summary>
-''' The documentation popup's jobs from the Food Package screen (open, browse, add, edit, delete,
+''' The documentation popup's actions from the Food Package screen (open, browse, add, edit, delete,
 ''' the Doc ID column, import from HIE), then the document rules and the HIE response handling.
 ''' Sample participants: 0 Maria (no HIE record), 1 Sofia (document 1, used by her formula; two HIE
 ''' records), 2 Diego (the HIE provider answers with an error).
@@ -126,7 +126,7 @@ Public Class DocumentationTests
 
 #End Region
 
-#Region " Jobs "
+#Region " Screen actions "
 
     <Fact>
     Public Sub DocumentationOpensModalPopupEditableWithTheScreen()

@@ -60,7 +60,7 @@ Public Class FoodRowTests
 
 #End Region
 
-#Region " Jobs "
+#Region " Screen actions "
 
     <Fact>
     Public Sub AddFoodAddsAnEmptyNewRowToTheThreeTablesOnItsCategoryCell()

@@ -11,7 +11,7 @@ Imports TALMEBEX.ClinicServicesDataModule.Interface.Services
 Imports TALMEBEX.FoodRuleController.Interface.BusinessEntities
 
 ''' <summary>
-''' Issue 3: add, date entry, model choice, edit, copy, delete, save, close, refresh and the
+''' Add, date entry, model choice, edit, copy, delete, save, close, refresh and the
 ''' packages made on opening, through the Food Package screen as the shell joins it; then the
 ''' date chaining, the profile choice and the save round trip.
 ''' </summary>
@@ -106,7 +106,7 @@ Public Class PackageTests
 
 #End Region
 
-#Region " Jobs "
+#Region " Screen actions "
 
     <Fact>
     Public Sub AddCreatesPackageWithProfileDefaultModel()

@@ -8,7 +8,7 @@ Imports TALMEBEX.ClinicServicesDataModule.Interface.Services
 Imports TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities
 
 ''' <summary>
-''' Build-and-start jobs: the menu nodes open the Food Package screen on the sample data, and
+''' Start: the menu nodes open the Food Package screen on the sample data, and
 ''' the screen follows the participant and package navigators and the over-age toggle.
 ''' </summary>
 Public Class StartTests

@@ -16,7 +16,7 @@ Imports TALMEBEX.ClinicServicesDataModule.Interface.Services
 ''' </summary>
 Public Class VerifyTests
 
-#Region " Jobs "
+#Region " Screen actions "
 
     <Fact>
     Public Sub VerifyMarksAPassingPackageAndAnEditDropsTheMark()
@@ -166,10 +166,10 @@ Public Class VerifyTests
             Dim rx As cParticipantRX = maria.cParticipantRXList(1)
             Assert.Empty(Check(rx, maria))
 
-            Dim rows As DataTable = rx.RxFoodPackage.Tables(0)
-            rows.Rows(1)("F1") = 1                                        ' lowfat milk 7 > 6
-            rows.Rows(2)("ItemID") = New Guid(InfantCereal)
-            rows.Rows(3).Delete()                                         ' deleted rows do not count
+            Dim table As DataTable = rx.RxFoodPackage.Tables(0)
+            table.Rows(1)("F1") = 1                                       ' lowfat milk 7 > 6
+            table.Rows(2)("ItemID") = New Guid(InfantCereal)
+            table.Rows(3).Delete()                                        ' deleted rows do not count
             Assert.Equal({"4833 Milk, Lowfat, Gallon|7|6|Fully Breastfeeding", "4832 Cheese, 16 oz|Fully Breastfeeding"}, Check(rx, maria))
 
             rx.PPro_ID = Guid.NewGuid()

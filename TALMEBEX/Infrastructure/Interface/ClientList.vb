@@ -56,10 +56,10 @@ Namespace TALMEBEX.Infrastructure.Interface.BusinessEntities
 
         Private Shared Function Matches(ByVal item As T, ByVal criteria As Hashtable) As Boolean
             If item Is Nothing Then Return False
-            For Each key As DictionaryEntry In criteria
-                Dim prop As PropertyInfo = item.GetType().GetProperty(CStr(key.Key))
+            For Each entry As DictionaryEntry In criteria
+                Dim prop As PropertyInfo = item.GetType().GetProperty(CStr(entry.Key))
                 Dim value As Object = prop.GetValue(item, Nothing)
-                If Not Object.Equals(value, key.Value) Then Return False
+                If Not Object.Equals(value, entry.Value) Then Return False
             Next
             Return True
         End Function
