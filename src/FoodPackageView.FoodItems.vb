@@ -12,7 +12,6 @@ Imports TALMEBEX.SecurityController.Interface
 Imports System.ComponentModel
 Imports System.Collections.Generic
 Imports Microsoft.Practices.CompositeUI.SmartParts
-Imports TALMEBEX.ClinicServicesDataModule.Interface.Enumerations
 
 
 Partial Public Class FoodPackageView

@@ -1,4 +1,3 @@
-Imports Infrastructure.Interface.BusinessEntities
 Imports TALMEBEX.Infrastructure.Interface
 Imports TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities
 Imports TALMEBEX.Infrastructure.Interface.Constants

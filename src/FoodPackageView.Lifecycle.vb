@@ -1,6 +1,4 @@
 Imports TALMEBEX.ClinicServicesDataModule.Interface
-Imports TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities.BusinessEntity
-Imports TALMEBEX.ClinicServicesDataModule.Interface.MessageContracts
 Imports TALMEBEX.Infrastructure.Interface
 Imports TALMEBEX.Infrastructure.Control
 Imports TALMEBEX.Infrastructure.Layout

@@ -1,21 +1,9 @@
 #Region "Imports"
-Imports TALMEBEX.Infrastructure.Interface.CompositeWeb.UI
 Imports TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities
-Imports TALMEBEX.Infrastructure.Interface.Security.Model
 Imports TALMEBEX.Infrastructure.Control
 Imports TALMEBEX.ClinicServicesDataModule.Interface
-Imports TALMEBEX.Infrastructure.Interface.Common.Indicators.Lookup
-Imports TALMEBEX.ClinicServicesDataModule.Interface.Constant
-Imports TALMEBEX.Infrastructure.Interface.Common
-Imports TALMEBEX.ClinicServicesDataModule.Interface.Utility
 Imports Microsoft.Practices.EnterpriseLibrary.Validation
 Imports TALMEBEX.Infrastructure.Interface
-Imports FoodRuleControllerInterface.WicFoodRuleInterface
-Imports TALMEBEX.Infrastructure.Interface.Constant
-Imports FoodRuleController.Interface
-
-Imports TALMEBEX.Infrastructure.Interface.Common.Enums
-Imports TALMEBEX.ClinicServicesDataModule.Interface.BusinessObjects.ClockingController
 
 #End Region
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _

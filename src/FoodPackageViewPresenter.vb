@@ -1,7 +1,6 @@
 Imports TALMEBEX.Infrastructure.Interface
 Imports TALMEBEX.Infrastructure.Library
 Imports TALMEBEX.Infrastructure.Interface.BusinessEntities
-Imports TALMEBEX.Infrastructure.Interface.BusinessEntities.CommonFilters
 Imports TALMEBEX.Infrastructure.Interface.Services
 Imports TALMEBEX.Infrastructure.Interface.WICExtensions
 Imports TALMEBEX.ClinicServicesDataModule.Interface
@@ -24,13 +23,10 @@ Imports TALMEBEX.SystemParameterController.Interface.Services
 Imports TALMEBEX.CacheConfigController.Interface.Services
 Imports TALMEBEX.ErrorMessageController.Interface.BusinessEntities
 Imports TALMEBEX.ErrorMessageController.Interface.Services
-Imports TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities.Enumerations
 Imports TALMEBEX.CSViewModule.Enumerations
 Imports TALMEBEX.LoginController.Interface.Services
 Imports TALMEBEX.SecurityController.Interface.Services
 Imports TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities.Custom.FoodBenefitsProrationItem
-Imports TALMEBEX.CSViewModule.FoodBenefitFormat
-Imports TALMEBEX.Infrastructure.Interface.Enumerations
 Imports System.Data.DataTable
 Imports TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities.Custom.FoodBenefitsProration
 Imports EDISDataDefinitions
