@@ -36,7 +36,7 @@ Partial Class FPDocumentationPopup
         Me.lblMedicalDiagnosis = New System.Windows.Forms.Label()
         Me.lblRenewalDate = New System.Windows.Forms.Label()
         Me.txtApprovedBy = New System.Windows.Forms.TextBox()
-        Me.Label1 = New System.Windows.Forms.Label()
+        Me.lblDocID = New System.Windows.Forms.Label()
         Me.txtDocID = New System.Windows.Forms.TextBox()
         Me.rdoMedicalDoc = New TALMEBEX.Infrastructure.Control.ToggleRadioButton()
         Me.rdoReligiousReason = New TALMEBEX.Infrastructure.Control.ToggleRadioButton()
@@ -44,14 +44,14 @@ Partial Class FPDocumentationPopup
         Me.FoodPackageDocNavigator = New TALMEBEX.Infrastructure.Control.NavigatorUserControl()
         Me.cboMedicalDiagnosis = New TALMEBEX.Infrastructure.Control.WICComboBox()
         Me.dtmRenewalDate = New TALMEBEX.Infrastructure.Control.WICDateTimePicker()
-        Me.WicTransparentPanel1 = New TALMEBEX.Infrastructure.Control.WICTransparentPanel()
-        Me.WicTransparentPanel2 = New TALMEBEX.Infrastructure.Control.WICTransparentPanel()
+        Me.pnlMedicalDoc = New TALMEBEX.Infrastructure.Control.WICTransparentPanel()
+        Me.pnlReligiousReason = New TALMEBEX.Infrastructure.Control.WICTransparentPanel()
         Me.hlpHelp = New System.Windows.Forms.HelpProvider()
         Me.btnImport = New System.Windows.Forms.Button()
         CType(Me.bsDocumentation, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.bsParticipantRx, System.ComponentModel.ISupportInitialize).BeginInit()
-        Me.WicTransparentPanel1.SuspendLayout()
-        Me.WicTransparentPanel2.SuspendLayout()
+        Me.pnlMedicalDoc.SuspendLayout()
+        Me.pnlReligiousReason.SuspendLayout()
         Me.SuspendLayout()
         '
         'lblModifiedUser
@@ -177,17 +177,17 @@ Partial Class FPDocumentationPopup
         Me.txtApprovedBy.TabIndex = 4
         Me.extPopupBase.SetValueType(Me.txtApprovedBy, TALMEBEX.Infrastructure.Control.AcceptedType.Text)
         '
-        'Label1
+        'lblDocID
         '
-        Me.Label1.Location = New System.Drawing.Point(48, 259)
-        Me.Label1.Name = "Label1"
-        Me.extPopupBase.SetNeverResize(Me.Label1, false)
-        Me.extPopupBase.SetRequired(Me.Label1, false)
-        Me.Label1.Size = New System.Drawing.Size(102, 20)
-        Me.Label1.TabIndex = 419
-        Me.Label1.Text = "Doc ID"
-        Me.Label1.TextAlign = System.Drawing.ContentAlignment.MiddleRight
-        Me.Label1.UseMnemonic = false
+        Me.lblDocID.Location = New System.Drawing.Point(48, 259)
+        Me.lblDocID.Name = "lblDocID"
+        Me.extPopupBase.SetNeverResize(Me.lblDocID, false)
+        Me.extPopupBase.SetRequired(Me.lblDocID, false)
+        Me.lblDocID.Size = New System.Drawing.Size(102, 20)
+        Me.lblDocID.TabIndex = 419
+        Me.lblDocID.Text = "Doc ID"
+        Me.lblDocID.TextAlign = System.Drawing.ContentAlignment.MiddleRight
+        Me.lblDocID.UseMnemonic = false
         '
         'txtDocID
         '
@@ -311,21 +311,21 @@ Partial Class FPDocumentationPopup
         Me.dtmRenewalDate.UsingShortDate = false
         Me.dtmRenewalDate.Value = New Date(CType(0,Long))
         '
-        'WicTransparentPanel1
+        'pnlMedicalDoc
         '
-        Me.WicTransparentPanel1.Controls.Add(Me.rdoMedicalDoc)
-        Me.WicTransparentPanel1.Location = New System.Drawing.Point(153, 41)
-        Me.WicTransparentPanel1.Name = "WicTransparentPanel1"
-        Me.WicTransparentPanel1.Size = New System.Drawing.Size(151, 27)
-        Me.WicTransparentPanel1.TabIndex = 420
+        Me.pnlMedicalDoc.Controls.Add(Me.rdoMedicalDoc)
+        Me.pnlMedicalDoc.Location = New System.Drawing.Point(153, 41)
+        Me.pnlMedicalDoc.Name = "pnlMedicalDoc"
+        Me.pnlMedicalDoc.Size = New System.Drawing.Size(151, 27)
+        Me.pnlMedicalDoc.TabIndex = 420
         '
-        'WicTransparentPanel2
+        'pnlReligiousReason
         '
-        Me.WicTransparentPanel2.Controls.Add(Me.rdoReligiousReason)
-        Me.WicTransparentPanel2.Location = New System.Drawing.Point(337, 41)
-        Me.WicTransparentPanel2.Name = "WicTransparentPanel2"
-        Me.WicTransparentPanel2.Size = New System.Drawing.Size(151, 28)
-        Me.WicTransparentPanel2.TabIndex = 421
+        Me.pnlReligiousReason.Controls.Add(Me.rdoReligiousReason)
+        Me.pnlReligiousReason.Location = New System.Drawing.Point(337, 41)
+        Me.pnlReligiousReason.Name = "pnlReligiousReason"
+        Me.pnlReligiousReason.Size = New System.Drawing.Size(151, 28)
+        Me.pnlReligiousReason.TabIndex = 421
         '
         'hlpHelp
         '
@@ -349,10 +349,10 @@ Partial Class FPDocumentationPopup
         Me.ClientSize = New System.Drawing.Size(631, 397)
         Me.ControlBox = false
         Me.Controls.Add(Me.btnImport)
-        Me.Controls.Add(Me.WicTransparentPanel2)
-        Me.Controls.Add(Me.WicTransparentPanel1)
+        Me.Controls.Add(Me.pnlReligiousReason)
+        Me.Controls.Add(Me.pnlMedicalDoc)
         Me.Controls.Add(Me.txtDocID)
-        Me.Controls.Add(Me.Label1)
+        Me.Controls.Add(Me.lblDocID)
         Me.Controls.Add(Me.txtApprovedBy)
         Me.Controls.Add(Me.txtAuthority)
         Me.Controls.Add(Me.lblAuthority)
@@ -387,17 +387,17 @@ Partial Class FPDocumentationPopup
         Me.Controls.SetChildIndex(Me.lblAuthority, 0)
         Me.Controls.SetChildIndex(Me.txtAuthority, 0)
         Me.Controls.SetChildIndex(Me.txtApprovedBy, 0)
-        Me.Controls.SetChildIndex(Me.Label1, 0)
+        Me.Controls.SetChildIndex(Me.lblDocID, 0)
         Me.Controls.SetChildIndex(Me.txtDocID, 0)
-        Me.Controls.SetChildIndex(Me.WicTransparentPanel1, 0)
-        Me.Controls.SetChildIndex(Me.WicTransparentPanel2, 0)
+        Me.Controls.SetChildIndex(Me.pnlMedicalDoc, 0)
+        Me.Controls.SetChildIndex(Me.pnlReligiousReason, 0)
         Me.Controls.SetChildIndex(Me.btnImport, 0)
         CType(Me.bsDocumentation, System.ComponentModel.ISupportInitialize).EndInit
         CType(Me.bsParticipantRx, System.ComponentModel.ISupportInitialize).EndInit
-        Me.WicTransparentPanel1.ResumeLayout(false)
-        Me.WicTransparentPanel1.PerformLayout
-        Me.WicTransparentPanel2.ResumeLayout(false)
-        Me.WicTransparentPanel2.PerformLayout
+        Me.pnlMedicalDoc.ResumeLayout(false)
+        Me.pnlMedicalDoc.PerformLayout
+        Me.pnlReligiousReason.ResumeLayout(false)
+        Me.pnlReligiousReason.PerformLayout
         Me.ResumeLayout(false)
         Me.PerformLayout
 
@@ -417,13 +417,13 @@ End Sub
     Friend WithEvents dtmRenewalDate As TALMEBEX.Infrastructure.Control.WICDateTimePicker
     Friend WithEvents lblRenewalDate As System.Windows.Forms.Label
     Friend WithEvents txtApprovedBy As System.Windows.Forms.TextBox
-    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents lblDocID As System.Windows.Forms.Label
     Friend WithEvents txtDocID As System.Windows.Forms.TextBox
     Friend WithEvents rdoMedicalDoc As TALMEBEX.Infrastructure.Control.ToggleRadioButton
     Friend WithEvents rdoReligiousReason As TALMEBEX.Infrastructure.Control.ToggleRadioButton
     Friend WithEvents bsParticipantRx As System.Windows.Forms.BindingSource
-    Friend WithEvents WicTransparentPanel1 As TALMEBEX.Infrastructure.Control.WICTransparentPanel
-    Friend WithEvents WicTransparentPanel2 As TALMEBEX.Infrastructure.Control.WICTransparentPanel
+    Friend WithEvents pnlMedicalDoc As TALMEBEX.Infrastructure.Control.WICTransparentPanel
+    Friend WithEvents pnlReligiousReason As TALMEBEX.Infrastructure.Control.WICTransparentPanel
     Friend WithEvents hlpHelp As System.Windows.Forms.HelpProvider
     Friend WithEvents btnImport As System.Windows.Forms.Button
 End Class

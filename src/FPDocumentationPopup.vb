@@ -210,7 +210,7 @@ Partial Public Class FPDocumentationPopup
             extPopupBase.SetRequired(lblAuthority, False)
             extPopupBase.SetRequired(lblApprovedBy, False)
             extPopupBase.SetRequired(lblAdditionalDetails, False)
-            extPopupBase.SetRequired(Label1, False)
+            extPopupBase.SetRequired(lblDocID, False)
         Else
             ' With neither type checked, the required markers keep what the previous call set.
             If Me.rdoReligiousReason.Checked Then
@@ -234,7 +234,7 @@ Partial Public Class FPDocumentationPopup
             Me.cboMedicalDiagnosis.ReadOnly = Not Me.rdoMedicalDoc.Checked
             cboMedicalDiagnosis.TabStop = Me.rdoMedicalDoc.Checked
             ' Doc ID is required for both documentation types.
-            extPopupBase.SetRequired(Label1, True)
+            extPopupBase.SetRequired(lblDocID, True)
         End If
     End Sub
 

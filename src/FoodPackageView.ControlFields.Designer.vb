@@ -25,7 +25,7 @@ Partial Class FoodPackageView
     Friend WithEvents bsParticipantRX As System.Windows.Forms.BindingSource
     Friend WithEvents bsContent As System.Windows.Forms.BindingSource
     Friend WithEvents lblSpecialDiet As System.Windows.Forms.Label
-    Friend WithEvents lblLoclUseOfPackage As System.Windows.Forms.Label
+    Friend WithEvents lblLockUseOfPackage As System.Windows.Forms.Label
     Friend WithEvents lblFoodPackageStatusUnVerified As System.Windows.Forms.Label
     Friend WithEvents colCategory As System.Windows.Forms.DataGridViewComboBoxColumn
     Friend WithEvents colCategoryDescription As System.Windows.Forms.DataGridViewTextBoxColumn
@@ -45,7 +45,7 @@ Partial Class FoodPackageView
     Friend WithEvents chkSelfReported As System.Windows.Forms.CheckBox
     Friend WithEvents txtDetails As System.Windows.Forms.TextBox
     Friend WithEvents lblWICFormulaLevel As System.Windows.Forms.Label
-    Friend WithEvents Label3 As Label
+    Friend WithEvents lblSpecialDietReason As Label
     Friend WithEvents lblDetails As System.Windows.Forms.Label
     Private WithEvents lblFoodPackagenameData As System.Windows.Forms.Label
     Friend WithEvents hpHelp As System.Windows.Forms.HelpProvider

@@ -30,14 +30,14 @@ Partial Class FoodPackageView
         Me.txtComment = New System.Windows.Forms.TextBox()
         Me.lblFoodPackagenameData = New System.Windows.Forms.Label()
         Me.lblSpecialDiet = New System.Windows.Forms.Label()
-        Me.lblLoclUseOfPackage = New System.Windows.Forms.Label()
+        Me.lblLockUseOfPackage = New System.Windows.Forms.Label()
         Me.lblFoodPackageStatusUnVerified = New System.Windows.Forms.Label()
         Me.btnDocumentation = New System.Windows.Forms.LinkLabel()
         Me.lblContract = New System.Windows.Forms.Label()
         Me.lblSelfReported = New System.Windows.Forms.Label()
         Me.txtDetails = New System.Windows.Forms.TextBox()
         Me.lblWICFormulaLevel = New System.Windows.Forms.Label()
-        Me.Label3 = New System.Windows.Forms.Label()
+        Me.lblSpecialDietReason = New System.Windows.Forms.Label()
         Me.lblDetails = New System.Windows.Forms.Label()
         Me.lblDuplicate = New System.Windows.Forms.Label()
         Me.rdoFull = New System.Windows.Forms.RadioButton()
@@ -429,17 +429,17 @@ Partial Class FoodPackageView
         Me.lblSpecialDiet.TextAlign = System.Drawing.ContentAlignment.TopRight
         Me.lblSpecialDiet.UseMnemonic = False
         '
-        'lblLoclUseOfPackage
+        'lblLockUseOfPackage
         '
-        Me.lblLoclUseOfPackage.AutoSize = True
-        Me.lblLoclUseOfPackage.Location = New System.Drawing.Point(301, 131)
-        Me.lblLoclUseOfPackage.Name = "lblLoclUseOfPackage"
-        Me.extBase.SetNeverResize(Me.lblLoclUseOfPackage, False)
-        Me.extBase.SetRequired(Me.lblLoclUseOfPackage, False)
-        Me.lblLoclUseOfPackage.Size = New System.Drawing.Size(105, 13)
-        Me.lblLoclUseOfPackage.TabIndex = 403
-        Me.lblLoclUseOfPackage.Text = "Do Not Auto-Update"
-        Me.lblLoclUseOfPackage.UseMnemonic = False
+        Me.lblLockUseOfPackage.AutoSize = True
+        Me.lblLockUseOfPackage.Location = New System.Drawing.Point(301, 131)
+        Me.lblLockUseOfPackage.Name = "lblLockUseOfPackage"
+        Me.extBase.SetNeverResize(Me.lblLockUseOfPackage, False)
+        Me.extBase.SetRequired(Me.lblLockUseOfPackage, False)
+        Me.lblLockUseOfPackage.Size = New System.Drawing.Size(105, 13)
+        Me.lblLockUseOfPackage.TabIndex = 403
+        Me.lblLockUseOfPackage.Text = "Do Not Auto-Update"
+        Me.lblLockUseOfPackage.UseMnemonic = False
         '
         'lblFoodPackageStatusUnVerified
         '
@@ -514,16 +514,16 @@ Partial Class FoodPackageView
         Me.lblWICFormulaLevel.TabIndex = 614
         Me.lblWICFormulaLevel.UseMnemonic = False
         '
-        'Label3
+        'lblSpecialDietReason
         '
-        Me.Label3.Location = New System.Drawing.Point(227, 152)
-        Me.Label3.Name = "Label3"
-        Me.extBase.SetNeverResize(Me.Label3, False)
-        Me.extBase.SetRequired(Me.Label3, False)
-        Me.Label3.Size = New System.Drawing.Size(244, 16)
-        Me.Label3.TabIndex = 615
-        Me.Label3.Text = "(Prescribed Formula/Food, Religious Reason)"
-        Me.Label3.UseMnemonic = False
+        Me.lblSpecialDietReason.Location = New System.Drawing.Point(227, 152)
+        Me.lblSpecialDietReason.Name = "lblSpecialDietReason"
+        Me.extBase.SetNeverResize(Me.lblSpecialDietReason, False)
+        Me.extBase.SetRequired(Me.lblSpecialDietReason, False)
+        Me.lblSpecialDietReason.Size = New System.Drawing.Size(244, 16)
+        Me.lblSpecialDietReason.TabIndex = 615
+        Me.lblSpecialDietReason.Text = "(Prescribed Formula/Food, Religious Reason)"
+        Me.lblSpecialDietReason.UseMnemonic = False
         '
         'lblDetails
         '
@@ -832,14 +832,14 @@ Partial Class FoodPackageView
         Me.Controls.Add(Me.grpView)
         Me.Controls.Add(Me.lblDuplicate)
         Me.Controls.Add(Me.lblDetails)
-        Me.Controls.Add(Me.Label3)
+        Me.Controls.Add(Me.lblSpecialDietReason)
         Me.Controls.Add(Me.lblWICFormulaLevel)
         Me.Controls.Add(Me.txtDetails)
         Me.Controls.Add(Me.lblSelfReported)
         Me.Controls.Add(Me.chkSelfReported)
         Me.Controls.Add(Me.lblContract)
         Me.Controls.Add(Me.btnDocumentation)
-        Me.Controls.Add(Me.lblLoclUseOfPackage)
+        Me.Controls.Add(Me.lblLockUseOfPackage)
         Me.Controls.Add(Me.lblSpecialDiet)
         Me.Controls.Add(Me.lblFoodPackagenameData)
         Me.Controls.Add(Me.txtComment)
@@ -900,14 +900,14 @@ Partial Class FoodPackageView
         Me.Controls.SetChildIndex(Me.txtComment, 0)
         Me.Controls.SetChildIndex(Me.lblFoodPackagenameData, 0)
         Me.Controls.SetChildIndex(Me.lblSpecialDiet, 0)
-        Me.Controls.SetChildIndex(Me.lblLoclUseOfPackage, 0)
+        Me.Controls.SetChildIndex(Me.lblLockUseOfPackage, 0)
         Me.Controls.SetChildIndex(Me.btnDocumentation, 0)
         Me.Controls.SetChildIndex(Me.lblContract, 0)
         Me.Controls.SetChildIndex(Me.chkSelfReported, 0)
         Me.Controls.SetChildIndex(Me.lblSelfReported, 0)
         Me.Controls.SetChildIndex(Me.txtDetails, 0)
         Me.Controls.SetChildIndex(Me.lblWICFormulaLevel, 0)
-        Me.Controls.SetChildIndex(Me.Label3, 0)
+        Me.Controls.SetChildIndex(Me.lblSpecialDietReason, 0)
         Me.Controls.SetChildIndex(Me.lblDetails, 0)
         Me.Controls.SetChildIndex(Me.lblDuplicate, 0)
         Me.Controls.SetChildIndex(Me.grpView, 0)

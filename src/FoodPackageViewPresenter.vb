@@ -53,7 +53,7 @@ Public Class FoodPackageViewPresenter
     Private _addRowsValid As Boolean = True 'screen validation used to enable/disable the ADD Rows buttons
     Private _newEffectiveDate As DateTime?
     Private _originalFoodPackages As ClientList(Of cParticipantRX)
-    Private _originalPartPartRX As ClientList(Of cParticipant)
+    Private _originalParticipants As ClientList(Of cParticipant)
 
     Private _originalFullContents As DataSet
     Private _originalTwoThirdsContents As DataSet
@@ -562,12 +562,12 @@ Public Class FoodPackageViewPresenter
         End Get
     End Property
 
-    Public Property OriginalPartPartRX As ClientList(Of cParticipant)
+    Public Property OriginalParticipants As ClientList(Of cParticipant)
         Get
-            Return _originalPartPartRX
+            Return _originalParticipants
         End Get
         Set(ByVal value As ClientList(Of cParticipant))
-            _originalPartPartRX = value
+            _originalParticipants = value
         End Set
     End Property
 
@@ -713,9 +713,9 @@ Public Class FoodPackageViewPresenter
 
             ' Snapshot clones are taken before BindData. CompareParticipantRXOnlyEditable
             ' compares the live packages against them at save and close.
-            OriginalPartPartRX = New ClientList(Of cParticipant)
+            OriginalParticipants = New ClientList(Of cParticipant)
             For Each p As cParticipant In BenefitFamily.CurrentParticipants
-                OriginalPartPartRX.Add(p.CloneMe)
+                OriginalParticipants.Add(p.CloneMe)
             Next
             View.BindData()
             AddFoodBenefitsAlerts()
@@ -2434,8 +2434,8 @@ Public Class FoodPackageViewPresenter
         Dim newParticipant As New cParticipant
         Dim oldParticipant As cParticipant
         Dim newRX, liveRX As New cParticipantRX
-        If Not OriginalPartPartRX Is Nothing Then
-            For Each oldParticipant In OriginalPartPartRX
+        If Not OriginalParticipants Is Nothing Then
+            For Each oldParticipant In OriginalParticipants
                 Dim map As New Hashtable
                 map.Add("ID", oldParticipant.ID)
                 If Not BenefitFamily Is Nothing AndAlso Not BenefitFamily.CurrentParticipants Is Nothing Then
@@ -2446,7 +2446,7 @@ Public Class FoodPackageViewPresenter
                             Dim rx_map As New Hashtable
                             rx_map.Add("ID", rx.ID)
                             ' Here liveRX comes from the live family and rx from the
-                            ' OriginalPartPartRX snapshot.
+                            ' OriginalParticipants snapshot.
                             liveRX = newParticipant.cParticipantRXList.FindFirstInTheList(rx_map)
 
                             ' A changed package starts with AutoEditIn True. Any difference
