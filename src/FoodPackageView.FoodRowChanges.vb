@@ -26,13 +26,15 @@ Partial Public Class FoodPackageView
     End Sub
 
     Private Sub bsContent_ListChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ListChangedEventArgs) Handles bsContent.ListChanged
-        ' ItemChanged also fires while the grid is loaded or a value is reformatted; _bLoadingGrid
-        ' skips the container sync and validation in that case.
+        ' ItemChanged also fires while the grid is loaded or a value is reformatted, and for each
+        ' value written below once the row's edit has ended; _bLoadingGrid skips the container
+        ' sync and validation in those cases.
         If e.ListChangedType = System.ComponentModel.ListChangedType.ItemChanged AndAlso
             Not CurrentParticipantRX Is Nothing AndAlso
             Not CurrentFoodItem Is Nothing AndAlso
             Not _bLoadingGrid Then
             Dim bKeyChanged As Boolean = False
+            _bLoadingGrid = True
 
             '****************************************************************************************************************************************
             'get description from cProductContainerReadOnly list and
@@ -263,6 +265,7 @@ Partial Public Class FoodPackageView
 
             AdjustName(CurrentParticipantRX)
             SetButtons()
+            _bLoadingGrid = False
         End If
     End Sub
 

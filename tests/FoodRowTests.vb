@@ -236,6 +236,28 @@ Public Class FoodRowTests
     End Sub
 
     <Fact>
+    Public Sub AnItemChosenAfterTheRowsEditEndedIsTakenOnce()
+        Using shell As ShellHarness = Start(Nothing)
+            Dim view As FoodPackageView = Edit(shell)
+            Dim cells As WICDataGridView = Grid(view)
+            Dim rx As cParticipantRX = Current(view)
+            Click(view, "btnAddFood")
+            Enter(cells, "colCategory", 6, Cat(2))
+            ' Closing the item list by a click elsewhere ends the row's edit while the cell is still
+            ' in edit, so each value that the item change writes raises ItemChanged at once.
+            ClickCell(cells, "colItem", 6)
+            If Not cells.IsCurrentCellInEditMode Then Assert.True(cells.BeginEdit(True))
+            CType(CType(ShellHarness.Member(view, "bsContent"), BindingSource).Current, DataRowView).EndEdit()
+            CType(cells.EditingControl, ComboBox).SelectedValue = Item(3)
+            Assert.True(cells.EndEdit())
+            Dim row As DataRow = rx.RxFoodPackage.Tables(0).Rows(6)
+            Assert.Equal({Item(3), "Cheese, 16 oz"}, {row("ItemID"), row("ItemDescription")})
+            Assert.Single(rx.cParticipantRxProdContainerList.Where(Function(c) c.PCon_ID = Item(3) AndAlso c.ContainerDuplicationNr = 6))
+            Assert.Equal({"This category, item and month are already on the food package.", "Month is required."}, Messages(shell).Take(2))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub FIQuantitiesFollowTheProductAndFIRules()
         Using shell As ShellHarness = Start(Nothing, """IntegerValue"": 6", """IntegerValue"": 4")
             Dim view As FoodPackageView = Edit(shell)
